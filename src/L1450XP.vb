@@ -212,13 +212,13 @@ Public Module L1450XP
     ' L1450 Asynchronous parameters
     Public slPar As SLOT_PAR
     ''' <summary>
-    ''' These shared copies are declared without the constructor. ADCPar.Chn, the ASyncPar arrays
-    ''' and the pd1450 arrays stay Nothing until the field is assigned a value built with New.
+    ''' These shared copies are built with the constructors that size their arrays. DAC_PAR has no
+    ''' arrays, so its default value serves.
     ''' </summary>
-    Public ADCPar As ADC_PAR
+    Public ADCPar As ADC_PAR = New ADC_PAR(0)
     Public DACPar As DAC_PAR
-    Public ASyncPar As ASYNC_PAR
-    Public pd1450 As PLATA_DESCR_1450
+    Public ASyncPar As ASYNC_PAR = New ASYNC_PAR(0)
+    Public pd1450 As PLATA_DESCR_1450 = New PLATA_DESCR_1450(0)
 
 
     ''' <summary>

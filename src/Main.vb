@@ -61,9 +61,10 @@ Public Module Main
 
         tmpThreads = Process.GetCurrentProcess.Threads
 
-        ' Any process thread already at Highest is lowered one step to AboveNormal.
+        ' Any process thread already at Highest is lowered one step to AboveNormal. Under Mono the
+        ' collection's items are Nothing.
         For i = 0 To tmpThreads.Count - 1
-            If tmpThreads.Item(i).PriorityLevel = ThreadPriorityLevel.Highest Then
+            If tmpThreads.Item(i) IsNot Nothing AndAlso tmpThreads.Item(i).PriorityLevel = ThreadPriorityLevel.Highest Then
                 tmpThreads.Item(i).PriorityLevel = ThreadPriorityLevel.AboveNormal
             End If
         Next

@@ -15,6 +15,13 @@ Public Class MultiChart
         vfRegistration
         vfSyncPeriods
     End Enum
+    ''' <summary>
+    ''' The message numbers MessageToAll handles.
+    ''' </summary>
+    Public Enum WMessages
+        chReset = 0
+        chSaveScales = 1
+    End Enum
     Public Enum MultiChartFrequencySource
         mcNone      ' Don't show frequency info for Stat chart
         mcResults   ' Data from given result (Load, ppSelected)
@@ -805,6 +812,9 @@ Public Class MultiChart
         ' Processes messages for ALL MultiCharts existing at this time
         '   by setting necessary mcVF... variables
         Dim NewDataGV As DataGridCell
+        ' Under Mono a grid has no rows until it is bound on a shown page, so UnSelect may fail
+        ' there, as CurrentCell may below; the grid then shows the position when it is painted.
+        On Error Resume Next
         If ActionType = VF_Type.vfRegistration Then
             ' unselect rows
             If (mcVFRegPresent And mcVFRegX >= 0 And mcViewMode = MultiChartViewMode.mcLCDataGrid) Then mcLCDataGrid.UnSelect(mcVFRegX)

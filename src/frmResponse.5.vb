@@ -59,6 +59,9 @@ Partial Public Class frmResponse
 			LC(I).Fill_DataRow(row)
 			dstExperiment.Tables(1).Rows.Add(row)
 		Next I
+		' Mono's DataGrid takes a current row only once its window exists, and the Options tab may
+		' not have been shown yet.
+		Dim GridHandle As IntPtr = dgrChannels.Handle
 		dgrChannels.CurrentRowIndex = 0
 		dgrChannels.Select(dgrChannels.CurrentRowIndex)
 		dgrChannels.Refresh()

@@ -17,7 +17,7 @@ Partial Public Class frmResponse
 	''' Starts False for each new form.
 	''' </summary>
 	Private MeIsLoaded As Boolean = False
-	Private TTip As System.Windows.Forms.ToolTip = New System.Windows.Forms.ToolTip
+	Friend TTip As System.Windows.Forms.ToolTip = New System.Windows.Forms.ToolTip
 
 #Region " Windows Form Designer generated code "
 
@@ -119,6 +119,74 @@ Partial Public Class frmResponse
 	Friend WithEvents tbbFileNewBlank As System.Windows.Forms.ToolBarButton
 	Friend WithEvents tbbFileNewOn As System.Windows.Forms.ToolBarButton
 	Friend WithEvents tbbFileOpen As System.Windows.Forms.ToolBarButton
+	Private components As System.ComponentModel.IContainer
+	Friend OptionsEditEnabled As Boolean
+	Friend StepEditEnabled As Boolean
+	Friend WithEvents ChannelADCThreshold As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTableStyle1 As System.Windows.Forms.DataGridTableStyle
+	Friend WithEvents DataGridTextBoxColumn1 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn2 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn3 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn4 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn5 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn6 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn7 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents DataGridTextBoxColumn8 As System.Windows.Forms.DataGridTextBoxColumn
+	Friend WithEvents Label1 As System.Windows.Forms.Label
+	Friend WithEvents Label2 As System.Windows.Forms.Label
+	Friend WithEvents Label3 As System.Windows.Forms.Label
+	Friend WithEvents Label4 As System.Windows.Forms.Label
+	Friend WithEvents Label5 As System.Windows.Forms.Label
+	Friend WithEvents Label6 As System.Windows.Forms.Label
+	Friend WithEvents Label7 As System.Windows.Forms.Label
+	Friend WithEvents MenuItem3 As System.Windows.Forms.MenuItem
+	Friend WithEvents clnADCThreshold As System.Data.DataColumn
+	Friend WithEvents cmbReg As System.Windows.Forms.ComboBox
+	Friend WithEvents cmbSync As System.Windows.Forms.ComboBox
+	Friend WithEvents dlgColor As System.Windows.Forms.ColorDialog
+	Friend WithEvents hsbReg As System.Windows.Forms.HScrollBar
+	Friend WithEvents hsbSync As System.Windows.Forms.HScrollBar
+	Friend WithEvents labComment As System.Windows.Forms.Label
+	Friend WithEvents lblChanged As System.Windows.Forms.Label
+	Friend WithEvents mnuExp As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExpManualStep As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExpReset As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExpStart As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuExpStop As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuFile As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuFileDAQOffLine As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuMStep As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuMStepDelete As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuMStepEdit As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuMStepInsert As System.Windows.Forms.MenuItem
+	Friend WithEvents mnuMStepNew As System.Windows.Forms.MenuItem
+	Friend WithEvents pnlCommon As System.Windows.Forms.Panel
+	Friend WithEvents pnlSelect As System.Windows.Forms.Panel
+	Friend WithEvents sep1 As System.Windows.Forms.ToolBarButton
+	Friend WithEvents sep11 As System.Windows.Forms.ToolBarButton
+	Friend WithEvents sep2 As System.Windows.Forms.ToolBarButton
+	Friend WithEvents sep21 As System.Windows.Forms.ToolBarButton
+	Friend WithEvents sep3 As System.Windows.Forms.ToolBarButton
+	Friend WithEvents sep31 As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbExcel As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbExpManualStep As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbExpReset As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbExpStart As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbExpStop As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbFileSave As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbFileSaveAs As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbInsertStep As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbStepDelete As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbStepEdit As System.Windows.Forms.ToolBarButton
+	Friend WithEvents tbbStepNew As System.Windows.Forms.ToolBarButton
+	Friend WithEvents txtComment As System.Windows.Forms.TextBox
+	Friend WithEvents txtDate As System.Windows.Forms.TextBox
+	Friend WithEvents txtExecutor As System.Windows.Forms.TextBox
+	Friend WithEvents txtExpADCFrequency As System.Windows.Forms.TextBox
+	Friend WithEvents txtExpRegPoints As System.Windows.Forms.TextBox
+	Friend WithEvents txtExperiment As System.Windows.Forms.TextBox
+	Friend WithEvents txtScenario As System.Windows.Forms.TextBox
+	Friend WithEvents txtStatus As System.Windows.Forms.TextBox
 #End Region
 
 End Class

@@ -15,6 +15,10 @@ Public Module mdlCharts
     ''' This is an upper index, so every chart array holds four entries, 0 to 3.
     ''' </summary>
     Public Const Max_Chart As Integer = 3
+    ''' <summary>
+    ''' Channels 0 to 9, 10 for sync periods and 11 for "Chart is Disabled".
+    ''' </summary>
+    Public Const LC_Max As Integer = 11
     Public Const Chart_Pad As Integer = 6
     Public Const SP As Integer = 4
     Public Const GridY_Width As Integer = 72

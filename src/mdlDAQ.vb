@@ -34,6 +34,8 @@ Module mdlDAQ
     ''' </summary>
     Public Const ADCBufSize As Integer = CInt(ADCFIFO) * ADCPages   ' OF L.394 p.8 - ADC Buffer size in words per channel.
     Public Const ADCPage_ms = 5
+    Public Const pADC As Int32 = 1          ' ADC stream id
+    Public Const pDAC As Int32 = 2          ' DAC stream id
     Public ADCMaxLevels() As Double = {10, 2.5, 0.625, 0.15625}
     Public Const DACFreq = 100          ' DAC Clock Ferquency in kHz
     Public Const DACMaxCode As Short = 2047

@@ -258,11 +258,11 @@ Module mdlDAQPipes
             If Not SkipDAC0 Then
                 If StepPulse0 = PulseModes.Pulse_Cyclic Then
                     ' Codes are masked to 12 bits; channel 1 slots also carry &H1000.
-                    Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CStep.PChannel0.NextTik And &HFFF)
+                    Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(CStep.PChannel0.NextTik And &HFFF))
                 Else
                     If ActSyncPulse0 Then
                         cur = CStep.PChannel0.NextTik
-                        If OverWrite OrElse cur <> LC(8).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), cur And &HFFF)
+                        If OverWrite OrElse cur <> LC(8).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(cur And &HFFF))
                         If CStep.PChannel0.PInd = 0 Then
                             ActSyncPulse0 = False
                             ' Without overwrite, writing ends as soon as no sync pulse remains
@@ -271,23 +271,23 @@ Module mdlDAQPipes
                         End If
                     Else
                         ' Idle level while no sync pulse is active.
-                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), LC(8).Data.CodeOf0 And &HFFF)
+                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(LC(8).Data.CodeOf0 And &HFFF))
                     End If
                 End If
             End If
             If Not SkipDAC1 Then
                 If StepPulse1 = PulseModes.Pulse_Cyclic Then
-                    Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CStep.PChannel1.NextTik And &HFFF Or &H1000)
+                    Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(CStep.PChannel1.NextTik And &HFFF Or &H1000))
                 Else
                     If ActSyncPulse1 Then
                         cur = CStep.PChannel1.NextTik
-                        If OverWrite OrElse cur <> LC(9).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), cur And &HFFF Or &H1000)
+                        If OverWrite OrElse cur <> LC(9).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(cur And &HFFF Or &H1000))
                         If CStep.PChannel1.PInd = 0 Then
                             ActSyncPulse1 = False
                             If Not OverWrite And Not ActSyncPulse0 Then Exit Sub
                         End If
                     Else
-                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), LC(9).Data.CodeOf0 And &HFFF Or &H1000)
+                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(LC(9).Data.CodeOf0 And &HFFF Or &H1000))
                     End If
                 End If
             End If

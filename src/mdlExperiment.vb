@@ -39,12 +39,12 @@ Module mdlExperiment
         fResponse.Refresh_Channels()
         Charts_Reset()
 
-        MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllSet, 1, MultiChart.VF_Type.vfRegistration)
-        MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllSet, 1, MultiChart.VF_Type.vfSyncPeriods)
-        MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfNewPoint, 0, MultiChart.VF_Type.vfRegistration)
-        MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfNewPoint, 0, MultiChart.VF_Type.vfSyncPeriods)
-        MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllRemove, 0, MultiChart.VF_Type.vfRegistration)
-        MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllRemove, 0, MultiChart.VF_Type.vfSyncPeriods)
+        MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllSet, 1, MultiChart.VF_Type.vfRegistration)
+        MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllSet, 1, MultiChart.VF_Type.vfSyncPeriods)
+        MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfNewPoint, 0, MultiChart.VF_Type.vfRegistration)
+        MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfNewPoint, 0, MultiChart.VF_Type.vfSyncPeriods)
+        MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllRemove, 0, MultiChart.VF_Type.vfRegistration)
+        MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllRemove, 0, MultiChart.VF_Type.vfSyncPeriods)
 
         For cmbInd As Integer = 0 To 3
             cmbChannel(cmbInd).SelectedIndex = 11
@@ -56,7 +56,7 @@ Module mdlExperiment
         fResponse.txtScenario.Text = ""
         fResponse.txtExperiment.Text = ""
         fResponse.txtExperiment.Tag = ""
-        fResponse.txtComment.Lines = Nothing
+        fResponse.txtComment.Lines = New String() {} ' Mono refuses Nothing here
 
         Experiment_SetDateTime(Now)
         Experiment_SetStatus(stExpStatus.ExpNew)
@@ -468,7 +468,7 @@ ToFileEr:
             End If
             Input(1, ExpSteps(StepInd).StepNumber)
             Input(1, ExpSteps(StepInd).StepType)
-            Input(1, ExpSteps(StepInd).StepDuration)
+            Input(1, ExpSteps(StepInd).StepDuration(False))
             Input(1, ExpSteps(StepInd).RegMode)
             Input(1, ExpSteps(StepInd).RegQuantity)
             Input(1, ExpSteps(StepInd).Data.RegDuration)
