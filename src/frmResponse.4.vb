@@ -770,8 +770,10 @@ Partial Public Class frmResponse
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.dgrSteps.CaptionVisible = False
         Me.dgrSteps.ContextMenu = Me.cmnStep
-        Me.dgrSteps.DataMember = "Steps"
-        Me.dgrSteps.DataSource = Me.dstExperiment
+        ' Bound to the table itself, as dgrChannels is: under Mono a grid bound through the data
+        ' set's "Steps" member does not follow the rows added to it.
+        Me.dgrSteps.DataMember = ""
+        Me.dgrSteps.DataSource = Me.tblSteps
         Me.dgrSteps.HeaderForeColor = System.Drawing.SystemColors.ControlText
         Me.dgrSteps.Location = New System.Drawing.Point(0, 100)
         Me.dgrSteps.Name = "dgrSteps"

@@ -106,6 +106,8 @@ Partial Public Class frmResponse
 			ExpSteps(I).Fill_DataRow(row)
 			dstExperiment.Tables(0).Rows.Add(row)
 		Next I
+		' Under Mono the grid misses a table's first row until its binding is refreshed.
+		CType(BindingContext(tblSteps), CurrencyManager).Refresh()
 		
 		If LastIndex <> -1 Then
 			dgrSteps.CurrentRowIndex = 0
@@ -350,15 +352,15 @@ Partial Public Class frmResponse
 		Main.fResponse.Close()
 	End Sub
 	
-	Private Sub mnuExpStart_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub mnuExpStart_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExpStart.Click
 		Experiment_Start(False)
 	End Sub
 	
-	Private Sub mnuExpStop_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub mnuExpStop_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExpStop.Click
 		Experiment_Stop()
 	End Sub
 	
-	Private Sub mnuExpManualStep_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub mnuExpManualStep_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExpManualStep.Click
 		'***********************************************************************
 		'****  mnuExpManualStep_Click - Process Menu Manual = Manual Step.   ****
 		'** User edits step parameteres, Experiment executes one step and PAUSE.*
@@ -382,7 +384,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-	Private Sub mnuExpReset_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub mnuExpReset_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExpReset.Click
 		
 		Dim result As MsgBoxResult
 
@@ -410,7 +412,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-	Private Sub mnuStepEdit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepEdit.Click
+	Private Sub mnuStepEdit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepEdit.Click, mnuMStepEdit.Click
 		
 		' The Steps tab is shown first so the grid being edited is visible.
 		tabResponse.SelectedTab = tabResponse.TabPages(0)
@@ -424,7 +426,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-	Private Sub mnuStepNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepNew.Click
+	Private Sub mnuStepNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepNew.Click, mnuMStepNew.Click
 		tabResponse.SelectedTab = tabResponse.TabPages(0)
 		
 		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = 999 Then
@@ -435,7 +437,7 @@ Partial Public Class frmResponse
 		Call Edit_NewStep(True, False)
 	End Sub
 	
-	Private Sub mnuStepInsert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepInsert.Click
+	Private Sub mnuStepInsert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepInsert.Click, mnuMStepInsert.Click
 		tabResponse.SelectedTab = tabResponse.TabPages(0)
 		
 		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = 999 Then
@@ -451,7 +453,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-	Private Sub mnuStepDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepDelete.Click
+	Private Sub mnuStepDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepDelete.Click, mnuMStepDelete.Click
 		tabResponse.SelectedTab = tabResponse.TabPages(0)
 		
 		Dim selIndex As Integer = Main.fResponse.dgrSteps.CurrentRowIndex
@@ -491,7 +493,7 @@ Partial Public Class frmResponse
 
 	End Sub
 	
-	Private Sub Common_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub Common_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtExecutor.TextChanged, txtComment.TextChanged
 		'************************************************************************
 		'* Common_TextChanged -      Group of Text box's routin                 *
 		'*                              on  user's changing of Text property    *
@@ -499,7 +501,7 @@ Partial Public Class frmResponse
 		Experiment_SetChanged(True)
 	End Sub
 	
-	Private Sub Common_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub Common_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtExecutor.GotFocus, txtComment.GotFocus
 		Dim Box As TextBox
 		
 		'*************************************************
@@ -544,7 +546,7 @@ Partial Public Class frmResponse
 		
 	End Sub
 
-	Private Sub mnuFileDAQOffLine_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub mnuFileDAQOffLine_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileDAQOffLine.Click
 		mnuFileDAQOffLine.Checked = Not mnuFileDAQOffLine.Checked
 	End Sub
 
@@ -610,7 +612,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-	Public Sub cmbReg_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Public Sub cmbReg_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbReg.SelectedIndexChanged
 		If Charts_State = stChart_States.Active Then
 			' Assigning hsbReg.Value raises hsbReg_ValueChanged, which sees the equal index and
 			' returns without touching cmbReg again.
@@ -656,7 +658,7 @@ Partial Public Class frmResponse
 		lbStringWriter.LockedTrace("<<SelectAndShow_cmbRegItem_IfActive Index " & (Index + 1), lbStringWriter.swTraceType.ShowInLoop)
 	End Sub
 	
-	Private Sub hsbReg_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub hsbReg_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles hsbReg.ValueChanged
 		' Combo and scrollbar each set the other. This equality test ends the loop once both hold
 		' the same index.
 		If hsbReg.Value = cmbReg.SelectedIndex Then
@@ -668,7 +670,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-	Public Sub cmbSync_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Public Sub cmbSync_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSync.SelectedIndexChanged
 		If Charts_State = stChart_States.Active Then
 			If cmbSync.SelectedIndex <> hsbSync.Value Then
 				hsbSync.Value = cmbSync.SelectedIndex
@@ -701,7 +703,7 @@ Partial Public Class frmResponse
 		lbStringWriter.LockedTrace("<<SelectAndShow_cmbSyncItem_IfActive Index " & (Index + 1), lbStringWriter.swTraceType.ShowInLoop)
 	End Sub
 	
-	Private Sub hsbSync_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub hsbSync_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles hsbSync.ValueChanged
 		If hsbSync.Value = cmbSync.SelectedIndex Then
 			Exit Sub
 		End If
@@ -736,7 +738,7 @@ Partial Public Class frmResponse
 
 	End Sub
 	
-	Private Sub txtExperiment_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub txtExperiment_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtExperiment.TextChanged
 		
 		' For example, experiment "Exp1", status "NEW" and scenario "Scen1" give "<Assembly_Name>:
 		' Exp1 [NEW] based on Scen1". The title is rebuilt only when this handler runs.

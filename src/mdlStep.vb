@@ -193,6 +193,8 @@ Public Module mdlStep
         ReDim Preserve ExpSteps(LastInd + 1)
         Dim NewRow As DataRow = fResponse.dstExperiment.Tables(0).NewRow
         fResponse.dstExperiment.Tables(0).Rows.Add(NewRow)
+        ' Under Mono the grid misses a table's first row until its binding is refreshed.
+        CType(fResponse.BindingContext(fResponse.tblSteps), CurrencyManager).Refresh()
         tempInd = EStep.Data.StepNumber - 1
 
         If tempInd < FirstToExec Then tempInd = FirstToExec 'may be?

@@ -5,17 +5,19 @@ Public Class StartTests
     Public Sub Start_ShowsTenChannelsAndANewExperiment()
         Ui.Run(
             Sub()
-                Dim tbl As DataTable = fResponse.dstExperiment.Tables(1)
+                Dim tbl As DataTable = Ui.StartChannels
                 Assert.Equal(10, tbl.Rows.Count)
                 For i As Integer = 0 To 9
                     Dim expected As DataRow = tbl.NewRow()
-                    LC(i).Fill_DataRow(expected)
+                    Dim ch As New Logical_Channel(CInt(IIf(i < 8, 0, 1)), i Mod 8)
+                    ch.Fill_DataRow(expected)
                     Assert.Equal(expected.ItemArray, tbl.Rows(i).ItemArray)
                 Next
                 Assert.Equal("Input-1", tbl.Rows(0)(0))
                 Assert.Equal("Output-2", tbl.Rows(9)(0))
-                Assert.Equal("New", fResponse.txtStatus.Text)
-                Assert.Equal(Assembly_Name, fResponse.Text)
+                Assert.Equal("±10 V", tbl.Rows(0)(4))
+                Assert.Equal("New", Ui.StartStatus)
+                Assert.Equal(Assembly_Name, Ui.StartTitle)
             End Sub)
     End Sub
 

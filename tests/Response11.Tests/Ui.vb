@@ -41,6 +41,11 @@ Public Module Ui
     ''' </summary>
     Public ReadOnly Dialogs As New List(Of String)
     Private ReadOnly Lock As New Object
+    ''' <summary>
+    ''' What the main window showed when it had opened.
+    ''' </summary>
+    Public StartChannels As DataTable
+    Public StartStatus, StartTitle As String
 
     Public Sub Start()
         SyncLock Lock
@@ -70,6 +75,11 @@ Public Module Ui
             If Now > until Then Throw New TimeoutException("The main window did not open.")
             Thread.Sleep(100)
         Loop
+        Run(Sub()
+                StartChannels = fResponse.dstExperiment.Tables(1).Copy()
+                StartStatus = fResponse.txtStatus.Text
+                StartTitle = fResponse.Text
+            End Sub)
     End Sub
 
     ''' <summary>
