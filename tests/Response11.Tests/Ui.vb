@@ -114,7 +114,7 @@ Public Module Ui
                     failure = ex
                 End Try
             End Sub))
-        If Not ar.AsyncWaitHandle.WaitOne(seconds * 1000) Then Throw New TimeoutException("The program's thread did not finish the action.")
+        If Not ar.AsyncWaitHandle.WaitOne(seconds * 1000) Then Throw New TimeoutException("The program's thread did not finish the action; dialogs: " & String.Join(" | ", Dialogs))
         If failure IsNot Nothing Then Throw New Exception("Failed on the program's thread: " & failure.Message, failure)
         Return result
     End Function
@@ -141,7 +141,7 @@ Public Module Ui
     ''' An answer that clicks the dialog's button with this text.
     ''' </summary>
     Public Function Click(ByVal buttonText As String) As Action(Of Form)
-        Return Sub(f) FindButton(f, buttonText).PerformClick()
+        Return Sub(f) Press(FindButton(f, buttonText))
     End Function
 
     ''' <summary>
@@ -150,9 +150,22 @@ Public Module Ui
     Public Function Fill(Of TForm As Form)(ByVal edit As Action(Of TForm), ByVal buttonText As String) As Action(Of Form)
         Return Sub(f)
                    edit(CType(f, TForm))
-                   FindButton(f, buttonText).PerformClick()
+                   Press(FindButton(f, buttonText))
                End Sub
     End Function
+
+    ''' <summary>
+    ''' Clicks the button as soon as it can take a click: a dialog that has only just opened may
+    ''' not be ready for one.
+    ''' </summary>
+    Public Sub Press(ByVal b As Button)
+        Dim until As Date = Now.AddSeconds(10)
+        Do Until b.CanSelect OrElse Now > until
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+        b.PerformClick()
+    End Sub
 
     ''' <summary>
     ''' The first control of the type in the form, depth first (InputBox's text box, for one).
@@ -185,14 +198,24 @@ Public Module Ui
         Return f.Text
     End Function
 
+    ''' <summary>
+    ''' A dialog that closes can be answered again the next time it is shown.
+    ''' </summary>
+    Private Sub Answered_Hidden(ByVal sender As Object, ByVal e As EventArgs)
+        Dim f As Form = CType(sender, Form)
+        If f.Visible Then Return
+        RemoveHandler f.VisibleChanged, AddressOf Answered_Hidden
+        Answered.Remove(f)
+    End Sub
+
     Private Sub Answer_Tick(ByVal sender As Object, ByVal e As EventArgs)
-        Answered.RemoveAll(Function(f) Not f.Visible)
         Dim top As Form = Nothing
         For Each f As Form In Application.OpenForms
             If f.Visible AndAlso f.Modal AndAlso f IsNot fResponse AndAlso Not Answered.Contains(f) Then top = f
         Next
         If top Is Nothing Then Return
         Answered.Add(top)
+        AddHandler top.VisibleChanged, AddressOf Answered_Hidden
         Dim answer As Action(Of Form) = Nothing
         SyncLock Answers
             If Answers.Count > 0 Then
