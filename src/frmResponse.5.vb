@@ -101,13 +101,15 @@ Partial Public Class frmResponse
 
 		' Rows are only appended, never cleared. Tables(0) must be emptied before calling this, or
 		' steps appear twice.
+		' Under Mono the grid loses its rows and current cell when an empty table gets its first
+		' row, so the rows are added while the grid is unbound.
+		dgrSteps.DataSource = Nothing
 		For I = 0 To LastIndex
 			row = dstExperiment.Tables(0).NewRow
 			ExpSteps(I).Fill_DataRow(row)
 			dstExperiment.Tables(0).Rows.Add(row)
 		Next I
-		' Under Mono the grid misses a table's first row until its binding is refreshed.
-		CType(BindingContext(tblSteps), CurrencyManager).Refresh()
+		dgrSteps.DataSource = tblSteps
 		
 		If LastIndex <> -1 Then
 			dgrSteps.CurrentRowIndex = 0

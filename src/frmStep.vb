@@ -131,6 +131,7 @@ Public Class frmStep
         Field.Location = New Point(124, top)
         Field.Size = New Size(115, 20)
         Field.TabIndex = FieldControl.Count
+        Field.Name = PropertyName
         grp.Controls.Add(cap)
         grp.Controls.Add(Field)
         FieldProperty.Add(PropertyName)

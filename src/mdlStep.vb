@@ -167,8 +167,8 @@ Public Module mdlStep
         If ExpSteps IsNot Nothing Then LastInd = ExpSteps.GetUpperBound(0)
 
         ' The new step starts as a copy of the selected step's parameters, or of defaults when no
-        ' row is selected.
-        If CurInd = -1 Then fStep.ExpStep.Parameters = New Experiment_Step(1) Else fStep.ExpStep.Parameters = ExpSteps(CurInd)
+        ' row is selected (under Mono an empty grid reports row 0).
+        If CurInd = -1 OrElse ExpSteps Is Nothing Then fStep.ExpStep.Parameters = New Experiment_Step(1) Else fStep.ExpStep.Parameters = ExpSteps(CurInd)
 
         ' When every step is Done, the first free position is right after the last step.
         If FirstToExec = -1 Then FirstToExec = LastInd + 1 'all steps have been done
@@ -192,9 +192,11 @@ Public Module mdlStep
         ' LastInd + 1.
         ReDim Preserve ExpSteps(LastInd + 1)
         Dim NewRow As DataRow = fResponse.dstExperiment.Tables(0).NewRow
+        ' Under Mono the grid loses its rows and current cell when an empty table gets its first
+        ' row, so the first one is added while the grid is unbound.
+        If LastInd = -1 Then fResponse.dgrSteps.DataSource = Nothing
         fResponse.dstExperiment.Tables(0).Rows.Add(NewRow)
-        ' Under Mono the grid misses a table's first row until its binding is refreshed.
-        CType(fResponse.BindingContext(fResponse.tblSteps), CurrencyManager).Refresh()
+        If LastInd = -1 Then fResponse.dgrSteps.DataSource = fResponse.tblSteps
         tempInd = EStep.Data.StepNumber - 1
 
         If tempInd < FirstToExec Then tempInd = FirstToExec 'may be?
