@@ -140,7 +140,7 @@ Public Class Experiment_Step
             ErrNumber = Err.Number
             On Error GoTo 0
             ' Accepts the numeric enum value, not the display text the getter returns.
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stStepStatus.StepError) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stStepStatus.StepDone) Then
                 Me.Data.StepStatus = CType(temp, stStepStatus)
             Else
                 Me.Data.StepStatus = stStepStatus.StepNew
