@@ -35,6 +35,14 @@ Public Module Experiments
     ''' </summary>
     Public ReadOnly Output1Pulses() As String = {"PulseMode0=1", "PulseType0=0", "PulseWidth0=2000", "PulseAmplitude0=1", "PulsePeriod0=5000"}
 
+    ''' <summary>
+    ''' A click on the toolbar's button, as the toolbar raises it.
+    ''' </summary>
+    Public Sub Press(ByVal b As ToolBarButton)
+        GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(fResponse.tlbCommands, New Object() {New ToolBarButtonClickEventArgs(b)})
+    End Sub
+
     Public Function Join(ByVal a() As String, ByVal ParamArray b() As String) As String()
         Dim r As New List(Of String)(a)
         r.AddRange(b)
