@@ -402,7 +402,8 @@ Public Module mdlMultiChart
 
     Public Sub MultiCharts_DestroyAllPages(ByVal tab As TabControl)
         Dim OldTbp As TabPage
-        For Each OldTbp In tab.TabPages
+        ' A copy of the pages: under Mono the collection itself shrinks as its pages are disposed.
+        For Each OldTbp In New ArrayList(tab.TabPages)
             If OldTbp.Tag = MultiChartPage_Signature Then
                 If OldTbp.Controls.Count <> 0 Then MultiChart_DestroyTree(OldTbp.Controls(0))
                 OldTbp.Dispose()
@@ -469,7 +470,7 @@ Public Module mdlMultiChart
         With mcRoot
             ' The fields go in this order: type, name, dock, width, height.
             ' MultiChart_TreeFromFile reads them back in the same order.
-            WriteLine(1, "&&&", "MultiChart", .mcType, .Name, .Dock, .Width, .Height)
+            WriteLine(1, "&&&", "MultiChart", .mcType, .mcName, .Dock, .Width, .Height)
             If .mcType = MultiChart.MultiChartType.mcUser Then
                 WRArray("mcLCShowChannel", .mcLCShowChannel)
                 WRArray("mcLCShowScale", .mcLCShowScale)
