@@ -1398,6 +1398,20 @@ Public Class MultiChart
             End If
         End If
     End Sub
+    ''' <summary>
+    ''' Mono's DataGrid never raises Paint, so a grid that is invalidated gets its table brought up
+    ''' to date here, once the work that invalidated it is done.
+    ''' </summary>
+    Private Sub mcAnyDataGrid_Invalidated(ByVal sender As Object, ByVal e As InvalidateEventArgs) Handles mcLCDataGrid.Invalidated, mcSyncDataGrid.Invalidated
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf MultiChart_FillTables))
+    End Sub
+    Private Sub MultiChart_FillTables()
+        If mcViewMode = MultiChartViewMode.mcLCDataGrid AndAlso ((LastpReg IsNot mcpReg) OrElse ((mcpReg IsNot Nothing) AndAlso (mcpReg.UserDataPoints <> LastpRegNextPoint))) Then
+            MultiChart_FillRegistrationTable(Me)
+        ElseIf mcViewMode = MultiChartViewMode.mcSyncDataGrid AndAlso ((LastpSync IsNot mcpSync) OrElse ((mcpSync IsNot Nothing) AndAlso (mcpSync.NextPoint <> LastpSyncNextPoint))) Then
+            MultiChart_FillSyncPeriodsTable(Me)
+        End If
+    End Sub
     Private Sub mcLCDataGrid_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles mcLCDataGrid.Paint
         LockedTrace(">> mcLCDataGrid_Paint", swTraceType.Graphics)
         ' A refill happens only when another result is shown or its point count changed since the

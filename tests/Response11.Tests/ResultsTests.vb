@@ -82,4 +82,72 @@ Public Class ResultsTests
                                    "Are you sure you want to Delete 'Four views' MultiChart Page?"}, Ui.Dialogs.ToArray)
     End Sub
 
+    <Fact>
+    Public Sub ShowInLoop_ShowsTheLastCompleteRegistrationWhileTheNewestFills()
+        Dim shown As New List(Of Experiment_Result)
+        Dim record As Result_SelectedEventHandler = Sub(r, t)
+                                                        If t = Experiment_Result.Res_Type.ADC_Results AndAlso r IsNot Nothing Then shown.Add(r)
+                                                    End Sub
+        Ui.Run(Sub()
+                   FileTests.Fill_Experiment()
+                   Dim complete As Experiment_Result = ExpSteps(0).pResFirst
+                   Dim filling As New Experiment_Result(Experiment_Result.Res_Type.ADC_Results, ExpRegPoints, 10, 90000, Now, ExpSteps(0))
+                   filling.NextPoint = ExpRegPoints \ 2
+                   Charts_Reset()
+                   SessionIsActive = False
+                   LastStatusStepInd = 0
+                   LastStatusValue = ExpSteps(0).Data.StepStatus
+                   AddHandler Result_Selected, record
+                   Try
+                       Charts_ShowInLoop()
+                   Finally
+                       RemoveHandler Result_Selected, record
+                   End Try
+                   Assert.Same(complete, shown(0))
+                   ' Once the run is over the newest is completed and shown.
+                   Assert.Same(filling, shown.Last)
+                   Assert.Equal(ExpRegPoints \ 2, filling.UserDataPoints)
+                   Assert.Equal(1, fResponse.cmbReg.SelectedIndex)
+                   Assert.Equal("90,000 mks", fResponse.lblRegStart_mks.Text)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SelectedResults_FillTheRegistrationAndSyncTables()
+        Ui.Run(Sub()
+                   FileTests.Fill_Experiment()
+                   fResponse.tabResponse.SelectedTab = fResponse.tbpResults
+                   Dim page As TabPage = fResponse.tabResults.TabPages.Cast(Of TabPage).First(Function(p) CStr(p.Tag) = MultiChartPage_Signature)
+                   fResponse.tabResults.SelectedTab = page
+                   Dim charts As List(Of MultiChart) = UserCharts(CType(page.Controls(0), MultiChart))
+                   charts(0).ViewMode_Switch(MultiChartViewMode.mcLCDataGrid, False)
+                   charts(1).ViewMode_Switch(MultiChartViewMode.mcSyncDataGrid, False)
+                   ' As after a file is opened: the first registration and sync result are selected.
+                   Charts_LoadExperiment()
+               End Sub)
+        ' The grids fill their tables when they paint.
+        Threading.Thread.Sleep(500)
+        Ui.Run(Sub()
+                   Dim reg As Experiment_Result = ExpSteps(0).pResFirst
+                   Dim row As DataRow = tblMemReg.Rows(7)
+                   Assert.Equal(DoubleToFixLenString(7 * 20 / ExpRegPoints) & " ms", row("Point"))
+                   Assert.Equal(DoubleToFixLenString(reg.UserData(0, 7)) & " V", row("0"))
+                   Assert.Equal(DoubleToFixLenString(reg.UserData(1, 7)) & " N", row("1"))
+                   row = tblMemSync.Rows(1)
+                   Assert.Equal("7,250 mks", row("StartShift"))
+                   Assert.Equal(DoubleToFixLenString(4.75) & " ms", row("Period"))
+                   Assert.Equal("", tblMemSync.Rows(2)("Period"))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChartScales_GrowByTheGoldenRatio()
+        Ui.Run(Sub()
+                   Dim expected() As Double = {1, 1.6, 2.6, 4.2, 6.9, 11.1, 17.9, 29, 47, 76, 123, 199}
+                   For ci As Integer = 0 To Max_Chart
+                       Assert.Equal(expected, cmbScale(ci).Items.Cast(Of Double).ToArray)
+                   Next
+               End Sub)
+    End Sub
+
 End Class
