@@ -114,8 +114,8 @@ Public Class ExcelWorkbook
 End Class
 
 Public Class ExcelWorksheet
-    Public ReadOnly Rows As New List(Of String())
-    Public ReadOnly Hidden As New List(Of Boolean)
+    Friend ReadOnly Data As New List(Of String())
+    Friend ReadOnly Hidden As New List(Of Boolean)
     Public ReadOnly QueryTables As ExcelQueryTables
     Friend ReadOnly App As ExcelApplication
 
@@ -136,14 +136,18 @@ Public Class ExcelWorksheet
         Return New ExcelRange(Me, CInt(digits), CInt(digits))
     End Function
 
+    Public Function Rows(ByVal Address As String) As ExcelRange
+        Return Range(Address)
+    End Function
+
     Public Function Columns(ByVal Address As String) As ExcelRange
         Return Range(Address)
     End Function
 
     Friend Sub WriteShownRows(ByVal FileName As String)
         Using w As New StreamWriter(FileName, False)
-            For i As Integer = 0 To Rows.Count - 1
-                If Not Hidden(i) Then w.WriteLine(String.Join(vbTab, Rows(i)))
+            For i As Integer = 0 To Data.Count - 1
+                If Not Hidden(i) Then w.WriteLine(String.Join(vbTab, Data(i)))
             Next
         End Using
     End Sub
@@ -169,28 +173,30 @@ Public Class ExcelRange
     End Sub
 
     Public Sub ClearContents()
-        For i As Integer = FirstRow - 1 To Math.Min(LastRow, Sheet.Rows.Count) - 1
-            Sheet.Rows(i) = New String() {}
+        For i As Integer = FirstRow - 1 To Math.Min(LastRow, Sheet.Data.Count) - 1
+            Sheet.Data(i) = New String() {}
         Next
     End Sub
 
     ''' <summary>
-    ''' Without a field it shows every row again. With a field it shows only the rows below the
-    ''' range's first row (the headings) whose field meets Criteria1: "=v" or "v" for equal to v,
-    ''' "&lt;&gt;v" for not equal to v.
+    ''' Switches the filter on with the range's first row as headings: every row shows.
     ''' </summary>
-    Public Sub AutoFilter(Optional ByVal Field As Object = Nothing, Optional ByVal Criteria1 As Object = Nothing, _
-                          Optional ByVal [Operator] As Object = Nothing)
-        Dim crit As String = CStr(Criteria1)
-        Dim notEqual As Boolean = crit.StartsWith("<>")
-        Dim value As String = crit.Substring(If(notEqual, 2, If(crit.StartsWith("="), 1, 0)))
-        For i As Integer = FirstRow To Sheet.Rows.Count - 1
-            If Field Is Nothing Then
-                Sheet.Hidden(i) = False
-            Else
-                Dim cell As String = If(Sheet.Rows(i).Length >= CInt(Field), Sheet.Rows(i)(CInt(Field) - 1), "")
-                Sheet.Hidden(i) = ((cell = value) = notEqual)
-            End If
+    Public Sub AutoFilter()
+        For i As Integer = FirstRow To Sheet.Data.Count - 1
+            Sheet.Hidden(i) = False
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Shows only the rows below the headings whose field meets Criteria1: "=v" or "v" for equal
+    ''' to v, "&lt;&gt;v" for not equal to v.
+    ''' </summary>
+    Public Sub AutoFilter(ByVal Field As Integer, ByVal Criteria1 As String, ByVal [Operator] As Integer)
+        Dim notEqual As Boolean = Criteria1.StartsWith("<>")
+        Dim value As String = Criteria1.Substring(If(notEqual, 2, If(Criteria1.StartsWith("="), 1, 0)))
+        For i As Integer = FirstRow To Sheet.Data.Count - 1
+            Dim cell As String = If(Sheet.Data(i).Length >= Field, Sheet.Data(i)(Field - 1), "")
+            Sheet.Hidden(i) = ((cell = value) = notEqual)
         Next
     End Sub
 End Class
@@ -251,11 +257,11 @@ Public Class ExcelQueryTable
     Public Sub Refresh(Optional ByVal BackgroundQuery As Boolean = True)
         Dim n As Integer = FirstRow - 1
         For Each line As String In File.ReadAllLines(FileName, System.Text.Encoding.Default)
-            While Sheet.Rows.Count <= n
-                Sheet.Rows.Add(New String() {})
+            While Sheet.Data.Count <= n
+                Sheet.Data.Add(New String() {})
                 Sheet.Hidden.Add(False)
             End While
-            Sheet.Rows(n) = SplitFields(line)
+            Sheet.Data(n) = SplitFields(line)
             n += 1
         Next
     End Sub
