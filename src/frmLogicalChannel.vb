@@ -85,7 +85,11 @@ Public Class frmLogicalChannel
         Me.Text = "Logical Channel"
     End Sub
 
-    Private Sub frmLogicalChannel_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    ''' <summary>
+    ''' Runs each time the dialog is shown, as the one form serves every edit.
+    ''' </summary>
+    Private Sub frmLogicalChannel_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+        If Not Visible Then Exit Sub
         Is_Changed = False
         With chn
             lblPhisicalName.Text = .PhisicalName

@@ -139,7 +139,11 @@ Public Class frmStep
         Return Field
     End Function
 
-    Private Sub frmStep_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    ''' <summary>
+    ''' Runs each time the dialog is shown, as the one form serves every edit.
+    ''' </summary>
+    Private Sub frmStep_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+        If Not Visible Then Exit Sub
         Dim i As Integer
         Is_Changed = False
         Dim names(LastChannel) As String

@@ -2,7 +2,7 @@
 ' keeps only the members that module calls and hands the port on to System.IO.Ports.SerialPort.
 Imports System.IO.Ports
 
-Namespace MSCommLib
+Namespace Global.MSCommLib
 
     Public Enum InputModeConstants
         comInputModeText = 0

@@ -38,7 +38,7 @@ Public Module Experiments
     ''' <summary>
     ''' A click on the toolbar's button, as the toolbar raises it.
     ''' </summary>
-    Public Sub Press(ByVal b As ToolBarButton)
+    Public Sub PressToolbar(ByVal b As ToolBarButton)
         GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
             Invoke(fResponse.tlbCommands, New Object() {New ToolBarButtonClickEventArgs(b)})
     End Sub

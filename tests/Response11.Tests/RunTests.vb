@@ -32,7 +32,7 @@ Public Class RunTests
                End Sub)
         Ui.ClearDialogs()
         Ui.Expect(Click("No"), Click("Yes"))
-        Ui.Run(Sub() Experiments.Press(fResponse.tbbExpStart), 60)
+        Ui.Run(Sub() Experiments.PressToolbar(fResponse.tbbExpStart), 60)
         Assert.Equal(New String() {"Do you want to save changes made to current Experiment?", "Start Experiment?"}, Ui.Dialogs.ToArray)
         Ui.Run(Sub()
                    Assert.Equal(New String() {"Done", "Done"}, Array.ConvertAll(ExpSteps, Function(s) tStepStatus(s.Data.StepStatus)))
