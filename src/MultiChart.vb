@@ -1416,18 +1416,14 @@ Public Class MultiChart
         LockedTrace(">> mcLCDataGrid_Paint", swTraceType.Graphics)
         ' A refill happens only when another result is shown or its point count changed since the
         ' last fill of the shared table.
-        If (LastpReg IsNot mcpReg) OrElse ((mcpReg IsNot Nothing) AndAlso (mcpReg.UserDataPoints <> LastpRegNextPoint)) Then
-            MultiChart_FillRegistrationTable(Me)
-        End If
+        MultiChart_FillTables()
         ' The VF row is selected again on every paint.
         If mcVFRegPresent Then Me.mcLCDataGrid.Select(mcVFRegX)
         LockedTrace("<< mcLCDataGrid_Paint", swTraceType.Graphics)
     End Sub
     Private Sub mcSyncDataGrid_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles mcSyncDataGrid.Paint
         LockedTrace(">> mcSyncDataGrid_Paint", swTraceType.Graphics)
-        If (LastpSync IsNot mcpSync) OrElse ((mcpSync IsNot Nothing) AndAlso (mcpSync.NextPoint <> LastpSyncNextPoint)) Then
-            MultiChart_FillSyncPeriodsTable(Me)
-        End If
+        MultiChart_FillTables()
         If mcVFSyncPresent Then Me.mcSyncDataGrid.Select(mcVFSyncX)
         LockedTrace("<< mcSyncDataGrid_Paint", swTraceType.Graphics)
     End Sub

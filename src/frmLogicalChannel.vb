@@ -152,7 +152,9 @@ Public Class frmLogicalChannel
 
     Private Sub Fields_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtADCChannelNumber.TextChanged, _
         cmbADCChannelRange.SelectedIndexChanged, txtUserLevelOf0.TextChanged, txtUserUnit.TextChanged, txtUnitsPerVolt.TextChanged
-        ' Shows the user range that the values typed so far give.
+        ' Shows the user range that the values typed so far give. Fill_DataRow also moves the
+        ' range list while the dialog is hidden; there is nothing to show then.
+        If Not Visible Then Exit Sub
         Dim c As New Logical_Channel(chn.Data.Type, chn.Data.Number)
         c.Data = chn.Data
         Assign_Fields(c, "")
