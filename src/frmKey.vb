@@ -45,8 +45,10 @@ Friend Class frmKey
 	
 	Private Sub btnOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btnOK.Click
 		Me.Tag = "OK"
-		' Hide ends ShowDialog but keeps the form, so HDC_GetKey can still read Tag and tRegKey.
-		Me.Hide()
+		' Ends ShowDialog through DialogResult (OK), as Cancel does, so the forms that the dialog
+		' disabled are enabled again (Hide alone leaves them disabled under Mono); the form is kept,
+		' so HDC_GetKey can still read Tag and tRegKey.
+		Me.DialogResult = System.Windows.Forms.DialogResult.OK
 	End Sub
 	
 	Private Sub tRegKey_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tRegKey.Enter

@@ -43,6 +43,8 @@ Public Class LicenceTests
                        Assert.Equal(stStepStatus.StepNew, ExpSteps(0).Data.StepStatus)
                        Assert.Equal(0, ExpSteps(0).ResRegNumber)
                        Assert.Equal("New", fResponse.txtStatus.Text)
+                       ' The refused key's dialog and its messages leave the main window taking input.
+                       Assert.True(fResponse.Enabled)
                    End Sub)
         Finally
             Registry.SetValue("HKEY_CURRENT_USER\" & TrialKey, name, original)
