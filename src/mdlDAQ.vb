@@ -484,12 +484,17 @@ Module mdlDAQ
     ''' numbers are 1-based for the row index.
     ''' </summary>
     Public Sub Response_AskUserInput()
-        Experiment_Navigation(False, True)
-        Dim t As String = Trim(InputBox("Enter text to store and Press Ok to finish Step." & vbCrLf & _
-         "Press Cancel to finish Step and leave User Text of the Step unchanged", Assembly_Name & " - User Input controlled Step Duration Dialog", CStep.Data.StepText))
-        If Not t = "" Then CStep.Data.StepText = Left(t, 80)
-        CStep.Fill_DataRow(fResponse.dstExperiment.Tables(0).Rows(CStep.Data.StepNumber - 1))
-        Experiment_Navigation(False, False)
+        ' The dialog and the form's controls are handled on the form's thread: under Mono a thread
+        ' that shows a form runs a message loop of its own on the one X connection, and the form's
+        ' thread then waits forever for an event that loop took.
+        fResponse.Invoke(New MethodInvoker(Sub()
+            Experiment_Navigation(False, True)
+            Dim t As String = Trim(InputBox("Enter text to store and Press Ok to finish Step." & vbCrLf & _
+             "Press Cancel to finish Step and leave User Text of the Step unchanged", Assembly_Name & " - User Input controlled Step Duration Dialog", CStep.Data.StepText))
+            If Not t = "" Then CStep.Data.StepText = Left(t, 80)
+            CStep.Fill_DataRow(fResponse.dstExperiment.Tables(0).Rows(CStep.Data.StepNumber - 1))
+            Experiment_Navigation(False, False)
+        End Sub))
         ' Setting the stop time to the current time ends the step at the next check.
         StopStepAt_mks = GTime_mks
 

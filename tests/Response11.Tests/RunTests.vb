@@ -68,6 +68,28 @@ Public Class RunTests
     End Sub
 
     <Fact>
+    Public Sub Start_OnTheResultsTab_EndsAUserInputStepThroughItsDialogAndRunsTheNext()
+        Ui.Run(Sub()
+                   Experiments.Blank()
+                   Experiments.AddStep("StepType=0")
+                   Experiments.AddStep("RegQuantity=1")
+                   fResponse.tabResponse.SelectedTab = fResponse.tbpResults
+               End Sub)
+        Ui.ClearDialogs()
+        ' The user answers after two seconds, while the step's registrations are being shown.
+        Ui.Expect(Click("No"), Click("Yes"),
+                  Sub(f) Threading.Tasks.Task.Delay(2000).ContinueWith(Sub(t) f.BeginInvoke(Fill(Of Form)(Sub(d) Find(Of TextBox)(d).Text = "hello user", "OK"), f)))
+        ' A hang on the form's thread fails here, after 60 seconds.
+        Ui.Run(Sub() Experiments.PressToolbar(fResponse.tbbExpStart), 60)
+        Assert.EndsWith(" - User Input controlled Step Duration Dialog", Ui.Dialogs(2))
+        Ui.Run(Sub()
+                   Assert.Equal(New String() {"Done", "Done"}, Array.ConvertAll(ExpSteps, Function(s) tStepStatus(s.Data.StepStatus)))
+                   Assert.Equal("hello user", fResponse.dstExperiment.Tables(0).Rows(0)(2))
+                   Assert.True(fResponse.mnuExpStart.Enabled)
+               End Sub, 10)
+    End Sub
+
+    <Fact>
     Public Sub SyncTest_FindsTheEdgeCrossingTheLevel()
         Ui.Run(Sub()
                    CStep = New Experiment_Step(1)
