@@ -76,7 +76,7 @@ Public Class RunTests
                    fResponse.tabResponse.SelectedTab = fResponse.tbpResults
                End Sub)
         Ui.ClearDialogs()
-        ' The user answers after two seconds, while the step's registrations are being shown.
+        ' The user answers after two seconds, while the board goes on registering the step.
         Ui.Expect(Click("No"), Click("Yes"),
                   Sub(f) Threading.Tasks.Task.Delay(2000).ContinueWith(Sub(t) f.BeginInvoke(Fill(Of Form)(Sub(d) Find(Of TextBox)(d).Text = "hello user", "OK"), f)))
         ' A hang on the form's thread fails here, after 60 seconds.
