@@ -58,9 +58,10 @@ Module mdlDAQPipes
             NextDACPBlockInd = Runtime.InteropServices.Marshal.ReadInt32(L1450XP.DACSyncAddr)
 
             ' ADC slot two pages (2000 slots) before the ADC page matching this DAC page. Example:
-            ' DAC position 5000 is page 10, so 10000 + 48000 = 58000, wrapped to 8000.
+            ' DAC position 5000 is page 10, so 10000 + 48000 = 58000, wrapped to 8000. The ADC
+            ' position runs 0 to 49000, so 50000 wraps to 0.
             PBlockToPut = (NextDACPBlockInd \ 500) * 1000 + 48000
-            If PBlockToPut > 50000 Then PBlockToPut -= 50000
+            If PBlockToPut >= 50000 Then PBlockToPut -= 50000
 
             ' Busy-wait, with no timeout, until the ADC position reaches that slot, so both rings
             ' are aligned in time.

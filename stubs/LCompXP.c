@@ -49,7 +49,7 @@ typedef struct {                /* ASYNC_PAR of L1450XP.vb */
 typedef struct {
     int16_t *ring;
     int32_t size;               /* words in the ring */
-    volatile int32_t counter;   /* words done in the current pass: page, 2 * page ... size */
+    volatile int32_t counter;   /* position in the ring: 0, page, 2 * page ... size - page, 0 */
 } STREAM;
 
 static const double ADCMaxLevels[4] = {10, 2.5, 0.625, 0.15625};
@@ -87,8 +87,8 @@ static void play_page(void)
         }
     }
     __sync_synchronize();
-    adc.counter = apos + ADC_PAGE;
-    dac.counter = dpos + DAC_PAGE;
+    adc.counter = (apos + ADC_PAGE) % adc.size;
+    dac.counter = (dpos + DAC_PAGE) % dac.size;
 }
 
 static void *board_thread(void *arg)

@@ -90,6 +90,22 @@ Public Class RunTests
     End Sub
 
     <Fact>
+    Public Sub Start_RunsAStepStartingWhereTheADCRingEnds()
+        ' The first step starts on DAC page 1, just after the ring's wrap. Its registration waits
+        ' for the 1 s sync timeout (Input-1 stays at 0) and 233 ms more, so the second step starts
+        ' on page 2, whose ADC slot two pages back is the ring's end, 50000.
+        Ui.Run(Sub()
+                   Experiments.Blank()
+                   Experiments.AddStep("RegQuantity=1", "SyncMode=1", "SyncSource=0", "SyncLevel=0.5", "SyncTimeout=1", "RegSync=True", "RegDelay=233")
+                   Experiments.AddStep("RegQuantity=1")
+               End Sub)
+        Ui.ClearDialogs()
+        Ui.Expect(Click("No"), Click("Yes"))
+        Ui.Run(Sub() Experiments.PressToolbar(fResponse.tbbExpStart), 60)
+        Ui.Run(Sub() Assert.Equal(New String() {"Done", "Done"}, Array.ConvertAll(ExpSteps, Function(s) tStepStatus(s.Data.StepStatus))), 10)
+    End Sub
+
+    <Fact>
     Public Sub SyncTest_FindsTheEdgeCrossingTheLevel()
         Ui.Run(Sub()
                    CStep = New Experiment_Step(1)
