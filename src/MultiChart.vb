@@ -375,9 +375,10 @@ Public Class MultiChart
                         If mcLCShowChannel(LCIndex) Then mcLCDataGrid.TableStyles(0).GridColumnStyles(LCIndex + 1).Width = ColumnWidth
                     End If
                     ' Cells carry the unit as text, so a unit change with a result on screen needs
-                    ' a full refill.
+                    ' a full refill; clearing LastpReg makes the fill start from the first row.
                     If mcLCUserUnit(LCIndex) <> Main.LC(LCIndex).Data.UserUnit AndAlso Not Me.mcpReg Is Nothing Then
                         mcLCUserUnit(LCIndex) = Main.LC(LCIndex).Data.UserUnit
+                        LastpReg = Nothing
                         MultiChart_FillRegistrationTable(Me)
                     End If
             End Select
@@ -876,10 +877,9 @@ Public Class MultiChart
                 Me.mcVFSyncPresent = True
             End If
 
-            ' Point index = pixel / point width, rounded by CInt. Example: width 3, x 10 gives 3
-            ' and x 11 gives 4. A single click moves the VF and a double click shows it in every
-            ' view.
-            RaiseEvent ViewFinder_Action(IIf(e.Clicks = 1, VF_Action.vfNewPoint, VF_Action.vfAllSet), CInt(e.X / Info_FFXPixelWidth), IIf(mcViewMode = MultiChartViewMode.mcLCChart, VF_Type.vfRegistration, VF_Type.vfSyncPeriods))
+            ' Point index = pixel \ point width, the point drawn under the cursor. Example: width 3,
+            ' x 9 to 11 give 3. A single click moves the VF and a double click shows it in every view.
+            RaiseEvent ViewFinder_Action(IIf(e.Clicks = 1, VF_Action.vfNewPoint, VF_Action.vfAllSet), e.X \ Info_FFXPixelWidth, IIf(mcViewMode = MultiChartViewMode.mcLCChart, VF_Type.vfRegistration, VF_Type.vfSyncPeriods))
 
         ElseIf (e.Button = Windows.Forms.MouseButtons.Right) Then
 
@@ -897,7 +897,7 @@ Public Class MultiChart
     Private Sub mcFF_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles mcFF.MouseMove
         If sender Is Me.mcMouse_Sender Then 'working with Scale
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                RaiseEvent ViewFinder_Action(VF_Action.vfNewPoint, CInt(e.X / Info_FFXPixelWidth), IIf(mcViewMode = MultiChartViewMode.mcLCChart, VF_Type.vfRegistration, VF_Type.vfSyncPeriods))
+                RaiseEvent ViewFinder_Action(VF_Action.vfNewPoint, e.X \ Info_FFXPixelWidth, IIf(mcViewMode = MultiChartViewMode.mcLCChart, VF_Type.vfRegistration, VF_Type.vfSyncPeriods))
             End If
         Else    ' Mouse was moved to the next sender's control's region ; Mouse Events are suppressed
             Me.mcMouse_Sender = Nothing

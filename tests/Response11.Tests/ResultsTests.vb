@@ -32,6 +32,17 @@ Public Class ResultsTests
         Return list
     End Function
 
+    ''' <summary>
+    ''' The charts of the first MultiChart page, shown, with FileTests' experiment loaded.
+    ''' </summary>
+    Private Shared Function FilledExperimentsCharts() As List(Of MultiChart)
+        FileTests.Fill_Experiment()
+        fResponse.tabResponse.SelectedTab = fResponse.tbpResults
+        Dim page As TabPage = fResponse.tabResults.TabPages.Cast(Of TabPage).First(Function(p) CStr(p.Tag) = MultiChartPage_Signature)
+        fResponse.tabResults.SelectedTab = page
+        Return UserCharts(CType(page.Controls(0), MultiChart))
+    End Function
+
     Private Shared Function NameDialog(ByVal name As String) As Action(Of Form)
         Return Fill(Of Form)(Sub(f) Find(Of TextBox)(f).Text = name, "OK")
     End Function
@@ -115,11 +126,7 @@ Public Class ResultsTests
     <Fact>
     Public Sub SelectedResults_FillTheRegistrationAndSyncTables()
         Ui.Run(Sub()
-                   FileTests.Fill_Experiment()
-                   fResponse.tabResponse.SelectedTab = fResponse.tbpResults
-                   Dim page As TabPage = fResponse.tabResults.TabPages.Cast(Of TabPage).First(Function(p) CStr(p.Tag) = MultiChartPage_Signature)
-                   fResponse.tabResults.SelectedTab = page
-                   Dim charts As List(Of MultiChart) = UserCharts(CType(page.Controls(0), MultiChart))
+                   Dim charts As List(Of MultiChart) = FilledExperimentsCharts()
                    charts(0).ViewMode_Switch(MultiChartViewMode.mcLCDataGrid, False)
                    charts(1).ViewMode_Switch(MultiChartViewMode.mcSyncDataGrid, False)
                    ' As after a file is opened: the first registration and sync result are selected.
@@ -137,6 +144,30 @@ Public Class ResultsTests
                    Assert.Equal("7,250 mks", row("StartShift"))
                    Assert.Equal(DoubleToFixLenString(4.75) & " ms", row("Period"))
                    Assert.Equal("", tblMemSync.Rows(2)("Period"))
+                   fResponse.dgrChannels.CurrentRowIndex = 1
+               End Sub)
+        ' A new unit of a channel on screen is written into every row of the table.
+        Ui.Expect(Fill(Of frmLogicalChannel)(Sub(f) f.txtUserUnit.Text = "kN", "OK"))
+        Ui.Run(Sub() fResponse.mnuEditChannelOptions.PerformClick())
+        Ui.Run(Sub() Assert.Equal(DoubleToFixLenString(ExpSteps(0).pResFirst.UserData(1, 7)) & " kN", tblMemReg.Rows(7)("1")))
+    End Sub
+
+    <Fact>
+    Public Sub ViewFinder_ClickAndDragPickThePointUnderTheCursor()
+        Ui.Run(Sub()
+                   Dim mc As MultiChart = FilledExperimentsCharts()(0)
+                   mc.ViewMode_Switch(MultiChartViewMode.mcLCChart, False)
+                   Charts_LoadExperiment()
+                   Dim w As Integer = mc.Info_FFXPixelWidth
+                   Assert.InRange(w, 2, 100)
+                   Dim mouse As Action(Of String, Integer, Integer) =
+                       Sub(name, clicks, x) GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                           Invoke(mc.mcFF, New Object() {New MouseEventArgs(MouseButtons.Left, clicks, x, 10, 0)})
+                   ' The last pixel of point 5, pressed, then point 7's dragged over.
+                   mouse("OnMouseDown", 1, 6 * w - 1)
+                   Assert.Equal(5, mc.mcVFRegX)
+                   mouse("OnMouseMove", 0, 8 * w - 1)
+                   Assert.Equal(7, mc.mcVFRegX)
                End Sub)
     End Sub
 
