@@ -609,7 +609,7 @@ Public Class Experiment_Step
                 If (ErrNumber = 0) AndAlso (50 <= temp) AndAlso (temp <= 9999) AndAlso (temp Mod 50 = 0) Then
                     .FrequencySamplePeriod = temp
                 Else
-                    .FrequencySamplePeriod = 10000
+                    .FrequencySamplePeriod = 1000
                     Err.Raise(vbObjectError + 513, , _
                              "Threshold Sampling Period of the Frequency Detector." & vbNewLine & vbNewLine & _
                              "'" & Period & "' is specified." & vbNewLine & _
@@ -857,7 +857,7 @@ Public Class Experiment_Step
             ' Smallest series period in ms: the series length in mks, rounded to the nearest ms.
             ' Example: 2000 mks * 10 pulses = 20000, and (20000 + 500) \ 1000 = 20 ms. Set Period
             ' and SeriesQuantity before this property.
-            minP = (Me.Pulse0.Period * Me.Pulse0.SeriesQuantity + 500) \ 1000
+            minP = (CLng(Me.Pulse0.Period) * Me.Pulse0.SeriesQuantity + 500) \ 1000
             ' The range check is skipped, and any integer is kept, when pulsing is disabled, the
             ' series has one pulse, pulsing is synchronous, or 0 (continuous) is given.
             If (ErrNumber = 0) AndAlso _
@@ -1143,7 +1143,7 @@ Public Class Experiment_Step
             Dim temp As Integer = Integer.Parse(Period)
             ErrNumber = Err.Number
             On Error GoTo 0
-            minP = (Me.Pulse1.Period * Me.Pulse1.SeriesQuantity + 500) \ 1000
+            minP = (CLng(Me.Pulse1.Period) * Me.Pulse1.SeriesQuantity + 500) \ 1000
             If (ErrNumber = 0) AndAlso _
                ((Me.Pulse1.Mode = stMode.Disabled) OrElse (Me.Pulse1.SeriesQuantity = 1) OrElse (Me.Pulse1.Sync) OrElse (temp = 0) OrElse _
                 ((minP <= temp) AndAlso (temp <= 99999))) Then

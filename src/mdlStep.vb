@@ -199,9 +199,9 @@ Public Module mdlStep
         If LastInd = -1 Then fResponse.dgrSteps.DataSource = fResponse.tblSteps
         tempInd = EStep.Data.StepNumber - 1
 
-        If tempInd < FirstToExec Then tempInd = FirstToExec 'may be?
-        ' The index is kept within FirstToExec..LastInd + 1. An appended step is renumbered to
-        ' match; otherwise the steps from tempInd onward move up one.
+        If tempInd < FirstToExec Then tempInd = FirstToExec : EStep.Data.StepNumber = tempInd + 1 'may be?
+        ' The index is kept within FirstToExec..LastInd + 1, and a step moved there is renumbered
+        ' to match; unless it is appended, the steps from tempInd onward move up one.
         If tempInd >= LastInd + 1 Then tempInd = LastInd + 1 : EStep.Data.StepNumber = tempInd + 1 Else Shift_Steps(tempInd, LastInd, 1)
 
         '*** fill cells

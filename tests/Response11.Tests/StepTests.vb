@@ -117,6 +117,14 @@ Public Class StepTests
                    Assert.Equal(New String() {"1", "2", "3", "4"}, Column(0))
                    Assert.Equal(3, ExpSteps(2).Data.StepNumber)
                End Sub)
+        ' A number typed before the first step not Done is moved there too.
+        Ui.Expect(StepDialog("StepNumber=1", "RegQuantity=8"))
+        Ui.Run(Sub() fResponse.mnuMStepInsert.PerformClick())
+        Ui.Run(Sub()
+                   Assert.Equal(New Integer() {1, 2, 8, 9, 3}, Array.ConvertAll(ExpSteps, Function(s) s.Data.RegQuantity))
+                   Assert.Equal(New String() {"1", "2", "3", "4", "5"}, Column(0))
+                   Assert.Equal(3, ExpSteps(2).Data.StepNumber)
+               End Sub)
     End Sub
 
     <Fact>
@@ -133,6 +141,24 @@ Public Class StepTests
         Ui.Run(Sub() fResponse.mnuMStepNew.PerformClick())
         Ui.Run(Sub() fResponse.dstExperiment.Tables(0).Rows.Clear())
         Assert.Equal(New String() {"It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is 999."}, Ui.Dialogs.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub PulseSeriesPeriod_OfASeriesLongerThanItsRangeIsContinuousOnly()
+        Ui.Run(Sub()
+                   Experiments.Blank()
+                   For Each ch As String In {"0", "1"}
+                       ' 5000 pulses of 1 s last 5000000 ms, beyond the 99999 ms a series period
+                       ' may have.
+                       Dim st As Experiment_Step = Experiments.AddStep("PulseMode" & ch & "=1", "PulsePeriod" & ch & "=1000000",
+                                                                       "PulseSeriesQuantity" & ch & "=5000", "PulseSeriesPeriod" & ch & "=0")
+                       Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() CallByName(st, "PulseSeriesPeriod" & ch, CallType.Let, "99999"))
+                       While ex.InnerException IsNot Nothing
+                           ex = ex.InnerException
+                       End While
+                       Assert.EndsWith("or 5000000 to 99999 ms.", ex.Message)
+                   Next
+               End Sub)
     End Sub
 
     <Fact>
