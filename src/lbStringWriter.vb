@@ -95,6 +95,12 @@ Public Module lbStringWriter
 End Sub
 
     Public Sub LockedTrace(ByVal str As String, Optional ByVal Trace_Mask As swTraceType = swTraceType.Global)
+        ' Global lines are always written; the other kinds only when Show_Trace_Mask holds them.
+        If Trace_Mask = swTraceType.Global OrElse (Trace_Mask And Show_Trace_Mask) <> 0 Then
+            SyncLock sw
+                twTraceListener.WriteLine(str)
+            End SyncLock
+        End If
         If SessionIsActive AndAlso CInt(System.Threading.Thread.CurrentThread.Priority) < 4 Then
             On Error Resume Next
             ' Integer assignment rounds: a gap of 2500 gives 2 and a 10 ms sleep, 1400 gives 1 and
