@@ -150,7 +150,8 @@ Public Class Pulsing_Channel
         Dim NP As Integer
         NP = SPulse.SeriesQuantity
         If SPulse.Type = stPulseType.Unipolar Then
-            NP = NP * 2
+            ' A pulse with no gap writes no blank, except a single synced one, whose blank is 20.
+            If SPulse.Period <> SPulse.Width OrElse (SPulse.Sync And NP = 1) Then NP = NP * 2
         Else
             If SPulse.Period = SPulse.Width Then
                 NP = NP * 2

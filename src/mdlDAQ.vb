@@ -184,12 +184,14 @@ Module mdlDAQ
             ret = API_FillADCparameters(L1450Device, ADCPar)
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_FillADCparameters returned ERROR.", 16)
+                DAQ_SessionClose(False)
                 Exit Function
             End If
             ADCUsedSize = ADCBufSize
             ret = API_RequestBufferStream(L1450Device, ADCUsedSize, pADC)
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_RequestBufferStream returned ERROR.", 16)
+                DAQ_SessionClose(False)
                 Exit Function
             End If
             ret = API_SetParametersStreamADC(L1450Device, ADCPar, ADCUsedSize, _
@@ -197,6 +199,7 @@ Module mdlDAQ
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_SetParametersStreamADC returned ERROR.", _
                 16)
+                DAQ_SessionClose(False)
                 Exit Function
             End If
             ' DAC
@@ -213,6 +216,7 @@ Module mdlDAQ
             ret = API_FillDACparameters(L1450Device, DACPar)
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_FillDACparameters returned ERROR.", 16)
+                DAQ_SessionClose(False)
                 Exit Function
             End If
             DACUsedSize = DACBufSize
@@ -220,12 +224,14 @@ Module mdlDAQ
             ret = API_RequestBufferStream(L1450Device, DACUsedSize, pDAC)
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_RequestBufferStream returned ERROR.", 16)
+                DAQ_SessionClose(False)
                 Exit Function
             End If
 
             ret = API_SetParametersStreamDAC(L1450Device, DACPar, DACUsedSize, DACDataAddr, DACSyncAddr, 2)
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_SetParametersStreamDAC returned ERROR", 16)
+                DAQ_SessionClose(False)
                 Exit Function
             End If
 
@@ -236,11 +242,13 @@ Module mdlDAQ
                 ret = API_InitStartLDevice(L1450Device)
                 If ret <> 0 Then
                     MsgBox("DAQ_SessionOpen: API_InitStartLDevice returned ERROR.", 16)
+                    DAQ_SessionClose(False)
                     Exit Function
                 End If
                 ret = API_StartLDevice(L1450Device)
                 If ret <> 0 Then
                     MsgBox("DAQ_SessionOpen: API_StartLDevice returned ERROR.", 16)
+                    DAQ_SessionClose(False)
                     Exit Function
                 End If
                 ' This is set before pipe processing starts, so it is already True when that
