@@ -280,10 +280,9 @@ Public Module L1450XP
         ' straight into the result.
         result = L1450XP.API_QueryInterface(tmpDevPtr, "", Get_L1450Device)
 
-        If result <> 0 Then Return IntPtr.Zero
+        If result <> 0 Then L1450XP.API_Release(tmpDevPtr) : Return IntPtr.Zero
 
-        ' The temporary instance is released only after the query has produced the returned
-        ' pointer.
+        ' The temporary instance is released once the query has produced the returned pointer.
         L1450XP.API_Release(tmpDevPtr)
 
     End Function

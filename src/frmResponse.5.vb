@@ -482,7 +482,8 @@ Partial Public Class frmResponse
 			End If
 		End If
 		
-		Is_Safe_To_OverWrite()
+		' Unsaved changes that the user did not let go keep the form open.
+		If Not Is_Safe_To_OverWrite() Then e.Cancel = True : Exit Sub
 		
 		If MsgBoxResult.No = MsgBox("Do you really want to exit Response?", MsgBoxStyle.YesNo + MsgBoxStyle.Question) Then
 			e.Cancel = True

@@ -394,7 +394,11 @@ Public Module mdlCharts
 		fResponse.hsbReg.Width = fResponse.btnNewChartTabPage.Left - fResponse.hsbReg.Left - SP - 2 * Border3DSize.Width
 		fResponse.hsbSync.Width = fResponse.hsbReg.Width
 
-		' The Graphics objects are taken again after the panels are resized.
+		' The Graphics objects are taken again after the panels are resized; the old ones are
+		' released first.
+		For cc = 0 To Max_Chart
+			pnlGridYGr(cc).Dispose() : pnlGridXGr(cc).Dispose() : pnlFGr(cc).Dispose()
+		Next
 		ReDim pnlGridYGr(Max_Chart)
 		pnlGridYGr(0) = fResponse.pnlGridY0.CreateGraphics
 		pnlGridYGr(1) = fResponse.pnlGridY1.CreateGraphics
@@ -599,7 +603,7 @@ Public Module mdlCharts
             cpt = pnlFGr(ChInd)
             cpt.Clear(Color.White)
             ' Draw Middle Line
-            cpt.DrawLine(New Pen(Color.Black), 0, pnlFHeight, pnl.Width - 2 * BorderWidth - 1, pnlFHeight)
+            cpt.DrawLine(Pens.Black, 0, pnlFHeight, pnl.Width - 2 * BorderWidth - 1, pnlFHeight)
 
             ' The body stays blank, apart from the middle line, when nothing is selected or the
             ' chart is disabled.
@@ -628,7 +632,7 @@ Public Module mdlCharts
                             cpt.DrawLine(penb, i * k, yR, i * k + 1, yR)
                         Next
                     End If
-                    penb = Nothing
+                    penb.Dispose()
                 Else
                     ReDim p(ExpRegPoints - 1)
                     If (pRes.Type = Experiment_Result.Res_Type.Sync_Results) Then
@@ -642,7 +646,9 @@ Public Module mdlCharts
                             p(i).Y = pnlFHeight - CInt(pRes.UserData(chi, i) * yNH)
                         Next
                     End If
-                    cpt.DrawLines(New Pen(ChartColor(ChInd), 1), p)
+                    penb = New Pen(ChartColor(ChInd), 1)
+                    cpt.DrawLines(penb, p)
+                    penb.Dispose()
                 End If
                 'Show
                 If ChartChannel(ChInd) = LC_Max - 1 Then
@@ -718,7 +724,7 @@ Public Module mdlCharts
         ' Positive Yn moves up from the zero pixel.
         Dim y As Integer = ZeroPixel - Yn * YStep   ' Current Grid Y position
         ' line
-        Gr.DrawLine(New Pen(Color.Black), P.Width - 7, y, P.Width - 1, y)
+        Gr.DrawLine(Pens.Black, P.Width - 7, y, P.Width - 1, y)
         ' bar format
         Dim rct As New RectangleF(0, CSng(y - YStep \ 2), CSng(P.Width - 7), CSng(YStep))
         ' The StringFormat is shared, so its alignment is set on every call.
@@ -730,7 +736,7 @@ Public Module mdlCharts
     Public Sub Charts_DrawXHairline(ByVal P As Panel, ByVal Gr As Graphics, ByVal Xn As Integer, ByVal XStep As Integer, ByVal XValue As Double)
         Dim x As Integer = Xn * XStep + Border3DSize.Width
         ' line
-        Gr.DrawLine(New Pen(Color.Black), x, 0, x, 6)
+        Gr.DrawLine(Pens.Black, x, 0, x, 6)
         ' bar
         Gr.DrawString(DoubleToFixLenString(XValue), P.Font, drawBrush, x, 6)
     End Sub

@@ -67,9 +67,9 @@ Module mdlExperiment
     End Sub
     Public Sub Experiment_LoadNormalOrBlank()
         ' The settings store full file paths (see Ask_ExperimentFile), so only the directory part
-        ' is used.
+        ' is used; the default scenario folder ends in "\" so that it is kept whole.
         Dim direct As String = Path.GetDirectoryName(GetSetting(Assembly_Name, "Settings", "ExperimentFilePath", "."))
-        Dim ScenariosDir As String = Path.GetDirectoryName(GetSetting(Assembly_Name, "Settings", "ScenarioFilePath", direct & "\Scenario"))
+        Dim ScenariosDir As String = Path.GetDirectoryName(GetSetting(Assembly_Name, "Settings", "ScenarioFilePath", direct & "\Scenario\"))
         Dim fname As String = ScenariosDir & "\Normal.csv"
         If System.IO.File.Exists(fname) Then
             Experiment_LoadScenarioOf(fname, False)

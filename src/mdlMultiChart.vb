@@ -207,6 +207,7 @@ Public Module mdlMultiChart
             ' The chart tree is torn down before the page is removed from the control.
             MultiChart_DestroyTree(tbp.Controls(0))
             tab.TabPages.Remove(tbp)
+            tbp.Dispose()
             Experiment_SetChanged(True)
         End If
     End Sub
