@@ -160,13 +160,10 @@ Public Class ResultsTests
                    Charts_LoadExperiment()
                    Dim w As Integer = mc.Info_FFXPixelWidth
                    Assert.InRange(w, 2, 100)
-                   Dim mouse As Action(Of String, Integer, Integer) =
-                       Sub(name, clicks, x) GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                           Invoke(mc.mcFF, New Object() {New MouseEventArgs(MouseButtons.Left, clicks, x, 10, 0)})
                    ' The last pixel of point 5, pressed, then point 7's dragged over.
-                   mouse("OnMouseDown", 1, 6 * w - 1)
+                   Ui.LeftMouse(mc.mcFF, "OnMouseDown", 1, 6 * w - 1)
                    Assert.Equal(5, mc.mcVFRegX)
-                   mouse("OnMouseMove", 0, 8 * w - 1)
+                   Ui.LeftMouse(mc.mcFF, "OnMouseMove", 0, 8 * w - 1)
                    Assert.Equal(7, mc.mcVFRegX)
                End Sub)
     End Sub

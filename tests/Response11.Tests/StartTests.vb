@@ -24,8 +24,7 @@ Public Class StartTests
     <Fact>
     Public Sub TraceList_LeftDoubleClickShowsTheProgramsThreads()
         Ui.Run(Sub()
-                   GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                       Invoke(lbStringWriter.TargetListBox, New Object() {New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)})
+                   Ui.LeftMouse(lbStringWriter.TargetListBox, "OnMouseDown", 2, 5)
                    Dim lines As List(Of String) = lbStringWriter.TargetListBox.Items.Cast(Of String).ToList
                    Assert.Contains(lines, Function(l) l.StartsWith("--- Process Threads Collection (") AndAlso l.EndsWith("): Main Start"))
                    Assert.EndsWith("): on Request", lines.Last(Function(l) l.StartsWith("--- ")))

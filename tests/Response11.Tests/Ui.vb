@@ -168,6 +168,15 @@ Public Module Ui
     End Sub
 
     ''' <summary>
+    ''' A left-button mouse event at (x, 5), raised as the control raises it: handler is "OnMouseDown"
+    ''' or "OnMouseMove".
+    ''' </summary>
+    Public Sub LeftMouse(ByVal c As Control, ByVal handler As String, ByVal clicks As Integer, ByVal x As Integer)
+        GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).
+            Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, clicks, x, 5, 0)})
+    End Sub
+
+    ''' <summary>
     ''' The first control of the type in the form, depth first (InputBox's text box, for one).
     ''' </summary>
     Public Function Find(Of TControl As Control)(ByVal parent As Control) As TControl
