@@ -1,5 +1,3 @@
-Imports MSCommLib
-
 #Region "frmResponse class"
 Partial Public Class frmResponse
     Inherits System.Windows.Forms.Form

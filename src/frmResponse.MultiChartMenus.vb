@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports MSCommLib
-
 Partial Public Class frmResponse
 	Inherits System.Windows.Forms.Form
 	

@@ -3,8 +3,6 @@
 Imports System.ComponentModel
 Imports System.Security
 Imports System.Windows.Forms
-Imports Command.ChartManagement
-Imports Response_1_1.Utilities
 Imports System.Drawing.Printing
 
 #End Region

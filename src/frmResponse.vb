@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports Response_1_1.clsExperiment
 Imports System.Drawing.Printing
 Imports Microsoft.VisualBasic
 Imports System
