@@ -37,7 +37,7 @@ Public Class Experiment_Step
         Me.Data.RegQuantity = 10
         ' Same formula as the minimum in RegDuration, so the default is the shortest allowed
         ' duration.
-        Me.Data.RegDuration = CInt(ExpRegPoints * 50 / 1000)
+        Me.Data.RegDuration = CInt(ExpRegPoints * ADCPBlockTime_mks / 1000)
         Me.Data.RegPeriod = 0
         Me.Data.RegSync = False
         Me.Data.RegDelay = 0
@@ -327,7 +327,7 @@ Public Class Experiment_Step
             ' Minimum duration in ms from the point count: 200 points would give 200 * 50 / 1000 =
             ' 10 ms. Accepted values are multiples of this minimum, from the minimum up to 9999,
             ' for example 10, 20 ... 9990.
-            RegMinDuration = CInt(ExpRegPoints * 50 / 1000)
+            RegMinDuration = CInt(ExpRegPoints * ADCPBlockTime_mks / 1000)
             If (ErrNumber = 0) Then
                 ' AndAlso binds tighter than OrElse, so with registration Disabled any integer is
                 ' taken unchecked. Set RegMode before this property.
@@ -468,7 +468,7 @@ Public Class Experiment_Step
             ErrNumber = Err.Number
             On Error GoTo 0
             ' SyncSource indexes LC, and SyncLevel and Synchronization_String read that channel.
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 9) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= LastChannel) Then
                 Me.Data.SyncSource = temp
             Else
                 Me.Data.SyncSource = 0
@@ -606,15 +606,15 @@ Public Class Experiment_Step
                 On Error GoTo 0
                 ' Multiples of 50 from 50 to 9950 mks; 9950 is the largest multiple of 50 not
                 ' above 9999.
-                If (ErrNumber = 0) AndAlso (50 <= temp) AndAlso (temp <= 9999) AndAlso (temp Mod 50 = 0) Then
+                If (ErrNumber = 0) AndAlso (ADCPBlockTime_mks <= temp) AndAlso (temp <= 9999) AndAlso (temp Mod ADCPBlockTime_mks = 0) Then
                     .FrequencySamplePeriod = temp
                 Else
                     .FrequencySamplePeriod = 1000
                     Err.Raise(vbObjectError + 513, , _
                              "Threshold Sampling Period of the Frequency Detector." & vbNewLine & vbNewLine & _
                              "'" & Period & "' is specified." & vbNewLine & _
-                             "Available values are: " & CStr(50) & " to " & CStr(9950) & " mks." & vbNewLine & _
-                             "Also it must be divisible by " & CStr(50) & ".")
+                             "Available values are: " & CStr(ADCPBlockTime_mks) & " to " & CStr(9950) & " mks." & vbNewLine & _
+                             "Also it must be divisible by " & CStr(ADCPBlockTime_mks) & ".")
                 End If
             End With
         End Set
@@ -717,8 +717,8 @@ Public Class Experiment_Step
             On Error GoTo 0
             ' Channel 0 limits come from logical channel 8. A bipolar amplitude must fit both
             ' signs: with limits -5 and 10 it is held to -5 ... 5.
-            minA = LC(8).Data.UserLevelMin
-            maxA = LC(8).Data.UserLevelMax
+            minA = LC(FirstOutputChannel).Data.UserLevelMin
+            maxA = LC(FirstOutputChannel).Data.UserLevelMax
             maxBiA = Math.Min(-minA, maxA)
             If (ErrNumber = 0) Then
                 ' With pulsing disabled any number is kept. Set Mode and Type before the
@@ -935,15 +935,15 @@ Public Class Experiment_Step
             ' Synchronous pulsing needs a delay of at least 30 ms; otherwise 0 is allowed. Set
             ' Sync first.
             If (ErrNumber = 0) AndAlso _
-               ((IIf(Me.Pulse0.Sync, 30, 0) <= temp) AndAlso (temp <= 999)) Then
+               ((IIf(Me.Pulse0.Sync, MinSyncPulseDelay_ms, 0) <= temp) AndAlso (temp <= 999)) Then
                 Me.Pulse0.Delay = temp
             Else
                 ' The fallback 30 is valid whether or not pulsing is synchronous.
-                Me.Pulse0.Delay = 30
+                Me.Pulse0.Delay = MinSyncPulseDelay_ms
                 Err.Raise(vbObjectError + 513, , _
                          "Synchronous Pulsing Start Delay of the Step." & vbNewLine & vbNewLine & _
                          "'" & Delay & "' is specified." & vbNewLine & _
-                         "Available values are: " & IIf(Me.Pulse0.Sync, 30, 0) & " to 999 ms.")
+                         "Available values are: " & IIf(Me.Pulse0.Sync, MinSyncPulseDelay_ms, 0) & " to 999 ms.")
             End If
         End Set
     End Property
@@ -1019,8 +1019,8 @@ Public Class Experiment_Step
             temp = Double.Parse(Amplitude)
             ErrNumber = Err.Number
             On Error GoTo 0
-            minA = LC(9).Data.UserLevelMin
-            maxA = LC(9).Data.UserLevelMax
+            minA = LC(LastOutputChannel).Data.UserLevelMin
+            maxA = LC(LastOutputChannel).Data.UserLevelMax
             maxBiA = Math.Min(-minA, maxA)
             If (ErrNumber = 0) Then
                 If (Me.Pulse1.Mode = stMode.Disabled) OrElse _
@@ -1217,14 +1217,14 @@ Public Class Experiment_Step
             ErrNumber = Err.Number
             On Error GoTo 0
             If (ErrNumber = 0) AndAlso _
-               ((IIf(Me.Pulse1.Sync, 30, 0) <= temp) AndAlso (temp <= 999)) Then
+               ((IIf(Me.Pulse1.Sync, MinSyncPulseDelay_ms, 0) <= temp) AndAlso (temp <= 999)) Then
                 Me.Pulse1.Delay = temp
             Else
-                Me.Pulse1.Delay = 30
+                Me.Pulse1.Delay = MinSyncPulseDelay_ms
                 Err.Raise(vbObjectError + 513, , _
                          "Synchronous Pulsing Start Delay of the Step." & vbNewLine & vbNewLine & _
                          "'" & Delay & "' is specified." & vbNewLine & _
-                         "Available values are: " & IIf(Me.Pulse1.Sync, 30, 0) & " to 999 ms.")
+                         "Available values are: " & IIf(Me.Pulse1.Sync, MinSyncPulseDelay_ms, 0) & " to 999 ms.")
             End If
         End Set
     End Property
@@ -1362,7 +1362,7 @@ Public Class Experiment_Step
                                                                                           IIf(lch = 0, PulseFreq0, PulseFreq1) & _
                                                                                           " Hz "
                     OutputChannel_String &= "'" & tPulseType(.Type) & "' " & .Width & " mks each, " & _
-                                            .Amplitude & " " & LC(8 + lch).UserUnit
+                                            .Amplitude & " " & LC(FirstOutputChannel + lch).UserUnit
             End Select
         End With
     End Function
@@ -1392,7 +1392,7 @@ Public Class Experiment_Step
 
         If (pSyncResLast Is Nothing) OrElse (pSyncResLast.NextPoint = ExpRegPoints) Then
             pRes = New Experiment_Result(Experiment_Result.Res_Type.Sync_Results, ExpRegPoints, _
-                                         10, StartedAt, StartedDate, Me)
+                                         ADCPBlockChannels, StartedAt, StartedDate, Me)
         Else
             pRes = pSyncResLast
         End If

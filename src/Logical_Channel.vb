@@ -48,11 +48,11 @@ Public Class Logical_Channel
                 ' The allowed range follows the current Type: inputs 0..7, outputs 0..1. Any other
                 ' type accepts any integer.
                 If Data.Type = 0 Then
-                    If (0 <= DecimalValue) And (DecimalValue < 8) Then
+                    If (0 <= DecimalValue) And (DecimalValue < InputChannels) Then
                         GoTo ok
                     End If
                 ElseIf Data.Type = 1 Then
-                    If (0 <= DecimalValue) And (DecimalValue < 2) Then
+                    If (0 <= DecimalValue) And (DecimalValue < OutputChannels) Then
                         GoTo ok
                     End If
                 Else
@@ -165,7 +165,7 @@ changed:
                 ' Inputs are limited by the ADC range's maximum level and outputs by ±5 V. Any
                 ' other type is always rejected.
                 If (((Data.Type = 0) AndAlso (Math.Abs(DoubleValue) <= mdlDAQ.ADCMaxLevels(Data.ADCChannelRange))) OrElse _
-                    ((Data.Type = 1) AndAlso (Math.Abs(DoubleValue) <= 5))) Then
+                    ((Data.Type = 1) AndAlso (Math.Abs(DoubleValue) <= DACMaxLevel))) Then
                     Data.UserLevelOf0 = DoubleValue
                     GoTo changed
                 End If
@@ -174,7 +174,7 @@ changed:
             On Error GoTo 0
             Data.UserLevelOf0 = 0 ' set default value
             Err.Raise(vbObjectError + 513, , "Logical Channel output Level of 0, Volts." + vbCrLf + vbCrLf + "'" + Value + "'" _
-                + " is specified." + vbCrLf + "Available values" + " are: ± " & IIf(Data.Type = 0, mdlDAQ.ADCMaxLevels(Data.ADCChannelRange), 5.0) & " V.")
+                + " is specified." + vbCrLf + "Available values" + " are: ± " & IIf(Data.Type = 0, mdlDAQ.ADCMaxLevels(Data.ADCChannelRange), DACMaxLevel) & " V.")
 
 changed:
             Set_UserRange(False)
@@ -270,7 +270,7 @@ changed:
     Public ReadOnly Property PhisicalNumber() As String
         Get
             ' Inputs map to 0..7 and outputs start at 8, e.g. Output 1 gives 9.
-            Return CStr(IIf(Data.Type = 0, 0, 8) + Data.Number) ' in CP
+            Return CStr(IIf(Data.Type = 0, FirstInputChannel, FirstOutputChannel) + Data.Number) ' in CP
         End Get
     End Property
 
@@ -355,20 +355,20 @@ changed:
             ' ±8000 codes span ±ADCMaxLevels(range) volts. For a 10 V level, VoltsPerCode =
             ' 0.00125. A zero level of 1 V gives CodeOf0 = 800, Min = -11 and Max = 9
             ' (UnitsPerVolt = 1).
-            Data.VoltsPerCode = mdlDAQ.ADCMaxLevels(Data.ADCChannelRange) / 8000
-            Data.UnitsPerCode = Data.UnitsPerVolt * mdlDAQ.ADCMaxLevels(Data.ADCChannelRange) / 8000
-            Data.CodeOf0 = Math.Round(Data.UserLevelOf0 * 8000 / mdlDAQ.ADCMaxLevels(Data.ADCChannelRange))
-            Data.UserLevelMin = Me.CodeToUserUnits(-8000)
-            Data.UserLevelMax = Me.CodeToUserUnits(8000)
+            Data.VoltsPerCode = mdlDAQ.ADCMaxLevels(Data.ADCChannelRange) / ADCMaxCode
+            Data.UnitsPerCode = Data.UnitsPerVolt * mdlDAQ.ADCMaxLevels(Data.ADCChannelRange) / ADCMaxCode
+            Data.CodeOf0 = Math.Round(Data.UserLevelOf0 * ADCMaxCode / mdlDAQ.ADCMaxLevels(Data.ADCChannelRange))
+            Data.UserLevelMin = Me.CodeToUserUnits(-ADCMaxCode)
+            Data.UserLevelMax = Me.CodeToUserUnits(ADCMaxCode)
         Else
-            If Math.Abs(Data.UserLevelOf0) > 5 Then GoTo reset
-            Data.VoltsPerCode = 5 / 2047
-            Data.UnitsPerCode = Data.UnitsPerVolt * 5 / 2047
+            If Math.Abs(Data.UserLevelOf0) > DACMaxLevel Then GoTo reset
+            Data.VoltsPerCode = DACMaxLevel / DACMaxCode
+            Data.UnitsPerCode = Data.UnitsPerVolt * DACMaxLevel / DACMaxCode
             ' Outputs use ±2047 codes for ±5 V, and the zero-level code is negated here. 1 V gives
             ' round(-409.4) = -409.
-            Data.CodeOf0 = Math.Round(-(Data.UserLevelOf0 * 2047) / 5)
-            Data.UserLevelMin = Me.CodeToUserUnits(-2047)
-            Data.UserLevelMax = Me.CodeToUserUnits(2047)
+            Data.CodeOf0 = Math.Round(-(Data.UserLevelOf0 * DACMaxCode) / DACMaxLevel)
+            Data.UserLevelMin = Me.CodeToUserUnits(-DACMaxCode)
+            Data.UserLevelMax = Me.CodeToUserUnits(DACMaxCode)
         End If
 
         Exit Sub

@@ -72,27 +72,27 @@ Public Class MultiChart
     Public mcType As MultiChartType
     Public mcViewMode As MultiChartViewMode = MultiChartViewMode.mcEmpty
     ' Logical Channel Data
-    Public mcLCShowChannel(9) As Boolean
-    Public mcLCShowScale(9) As Boolean
-    Public mcLCShowAsDots(9) As Boolean         ' True - show data as dots, False - show data as curve
+    Public mcLCShowChannel(LastChannel) As Boolean
+    Public mcLCShowScale(LastChannel) As Boolean
+    Public mcLCShowAsDots(LastChannel) As Boolean         ' True - show data as dots, False - show data as curve
     ''' <summary>
     ''' Index 0 is the Point column and 1..10 are the channels.
     ''' </summary>
     Public mcLCTableColWidth(10) As Integer     ' Width of data column in the table
     Public mcVFRegPresent As Boolean = False
     Public mcVFRegX As Integer
-    Public mcLCUserLevelMax(9) As Double        ' Vertical scale settings
+    Public mcLCUserLevelMax(LastChannel) As Double        ' Vertical scale settings
     ''' <summary>
     ''' Positive values move the zero line up and negative values move it down, as in
     ''' Info_FFZeroPixel.
     ''' </summary>
     Public mcLCZeroPixelShift As Double = 0
     Public mcLCPixelsHeight As Integer = 201
-    Public mcLCSignalPerPixel(9) As Double
-    Public mcLCColor(9) As Color
-    Public mcLCUserUnit(9) As String            ' For every channel
+    Public mcLCSignalPerPixel(LastChannel) As Double
+    Public mcLCColor(LastChannel) As Color
+    Public mcLCUserUnit(LastChannel) As String            ' For every channel
     Public mcLCScaleXUnit As String = "ms"         ' the only scale_unit for all channels
-    Public mcLCScaleY(9) As PanelDblBuf
+    Public mcLCScaleY(LastChannel) As PanelDblBuf
     ' Sync Periods Data
     Public mcSyncShowScale As Boolean = True
     Public mcSyncShowAsDots As Boolean = False
@@ -318,7 +318,7 @@ Public Class MultiChart
     Private Sub MultiChart_AcceptLCData(ByVal LCIndex As Integer)
         ' -1 stands for all ten channels.
         If LCIndex = -1 Then
-            For ch As Integer = 0 To 9
+            For ch As Integer = 0 To LastChannel
                 MultiChart_AcceptLCData(ch)
             Next
         Else
@@ -424,7 +424,7 @@ Public Class MultiChart
         ViewMode_ControlsCreateIfNotPresent(mcViewMode)
         ' Select mcLCShowChannel, mcSyncShowScale
         If ForceChannelsAutoOn Then mcSyncShowScale = True
-        For ch As Integer = 0 To 9
+        For ch As Integer = 0 To LastChannel
             ' Only channels whose name differs from the default name are switched on. None is ever
             ' switched off here.
             If ForceChannelsAutoOn AndAlso Main.LC(ch).Name <> mdlLogicalChannel.Default_LCName_v11(Main.LC(ch).Data.Type, Main.LC(ch).Data.Number) Then mcLCShowChannel(ch) = True
@@ -1159,7 +1159,7 @@ Public Class MultiChart
             divisorWidth = Info_FFXPointCenter(Me.mcFF.ClientSize.Width)
             If mcViewMode = MultiChartViewMode.mcLCChart Then
                 ' Drawn from 9 down to 0, so channel 0 ends on top.
-                For ch = 9 To 0 Step -1
+                For ch = LastChannel To 0 Step -1
                     If Me.mcLCShowChannel(ch) Then    ' if only single pixel width must share color with horizontal and VF lines
                         Dim divisorHeight As Double = Me.mcLCSignalPerPixel(ch)
                         dPenAnyColor.Color = Me.mcLCColor(ch)

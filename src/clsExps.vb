@@ -68,7 +68,7 @@ Public Class Experiment_Result
         Dim DS As Double
 
         Dim CHCount As Integer
-        CHCount = 9
+        CHCount = LastChannel
         Dim MaxPoint As Integer
         MaxPoint = NextPoint - 1
         Dim LPnt As Integer
@@ -84,7 +84,7 @@ Public Class Experiment_Result
             DS = 0
             ' Channels 8 and 9 are the two output channels (LC(8 + Ch) in Pulsing_Channel). Their
             ' codes are mapped to output codes before conversion.
-            If c <= 7 Then
+            If c <= LastInputChannel Then
                 For k = 0 To MaxPoint
                     UserData(c, k) = Chan.CodeToUserUnits(ADCData(k * LPnt + c))
                     If DS < Math.Abs(UserData(c, k)) Then DS = Math.Abs(UserData(c, k))
@@ -130,7 +130,7 @@ Public Class Pulsing_Channel
         DACCh = Ch
 
         SPulse = IIf(DACCh = 0, EStep.Pulse0, EStep.Pulse1)
-        LCh = LC(8 + Ch)
+        LCh = LC(FirstOutputChannel + Ch)
 
         ' NumberOfPoints must count exactly the entries Fill_Points writes, or Add_Pulse runs past
         ' the end of VD.
@@ -160,7 +160,7 @@ Public Class Pulsing_Channel
             End If
         End If
         If SPulse.Sync Then
-            If SPulse.Delay > 30 Then NP += 1
+            If SPulse.Delay > MinSyncPulseDelay_ms Then NP += 1
         Else
             If SPulse.SeriesQuantity <> 1 Then
                 If SPulse.SeriesPeriod <> 0 Then
@@ -180,8 +180,8 @@ Public Class Pulsing_Channel
     Private Sub Fill_Points()
         PInd = 0
         If SPulse.Sync Then
-            If SPulse.Delay > 30 Then
-                Add_Pulse(0, 0, stPulseType.Unipolar, 1000 * (SPulse.Delay - 30))
+            If SPulse.Delay > MinSyncPulseDelay_ms Then
+                Add_Pulse(0, 0, stPulseType.Unipolar, 1000 * (SPulse.Delay - MinSyncPulseDelay_ms))
             End If
         End If
 
@@ -219,11 +219,11 @@ Public Class Pulsing_Channel
         ' Times become ticks of 20 units each. A nonzero time shorter than one tick still lasts 1
         ' tick, so 30 gives 1 and 10 gives 1.
         If Width <> 0 Then
-            Width = Width \ 20
+            Width = Width \ DACPBlockTime_mks
             If Width = 0 Then Width = 1
         End If
         If Blank <> 0 Then
-            Blank = Blank \ 20
+            Blank = Blank \ DACPBlockTime_mks
             If Blank = 0 Then Blank = 1
         End If
 

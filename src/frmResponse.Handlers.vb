@@ -23,9 +23,9 @@ Partial Public Class frmResponse
 		txtExpADCFrequency.Text = CStr(ExpADCFrequency)
 		
 		' These timing figures are fixed text and are not derived from ExpADCFrequency.
-		labComment.Text = "ADC channel sampling period is " & CStr(50) & _
+		labComment.Text = "ADC channel sampling period is " & CStr(ADCPBlockTime_mks) & _
 		                  " mks (with " & CStr(5#) & " mks channels shift)." & vbCrLf & _
-		                  "DAC channel sampling period is " & CStr(20) & _
+		                  "DAC channel sampling period is " & CStr(DACPBlockTime_mks) & _
 		                  " mks (with " & CStr(10#) & " mks channels shift)."
 		
 		'INITIALIZE Logical Channel
@@ -54,7 +54,7 @@ Partial Public Class frmResponse
 		Dim I As Integer
 		Dim row As DataRow
 		
-		For I = 0 To 9
+		For I = 0 To LastChannel
 			row = dstExperiment.Tables(1).NewRow
 			LC(I).Fill_DataRow(row)
 			dstExperiment.Tables(1).Rows.Add(row)
@@ -73,7 +73,7 @@ Partial Public Class frmResponse
 		
 		' This writes into existing rows by position, so Fill_Channels must have run once and the
 		' rows must keep LC order.
-		For I = 0 To 9
+		For I = 0 To LastChannel
 			LC(I).Fill_DataRow(dstExperiment.Tables(1).Rows(I))
 			' Every row is unselected before the current one is reselected, so no stale highlight
 			' remains.

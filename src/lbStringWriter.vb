@@ -101,7 +101,7 @@ End Sub
                 twTraceListener.WriteLine(str)
             End SyncLock
         End If
-        If SessionIsActive AndAlso CInt(System.Threading.Thread.CurrentThread.Priority) < 4 Then
+        If SessionIsActive AndAlso System.Threading.Thread.CurrentThread.Priority < System.Threading.ThreadPriority.Highest Then
             On Error Resume Next
             ' Integer assignment rounds: a gap of 2500 gives 2 and a 10 ms sleep, 1400 gives 1 and
             ' Sleep(0).

@@ -110,50 +110,50 @@ Module mdlDAQ
             On Error Resume Next
             L1450Device = Get_L1450Device(0)
             If Err.Number <> 0 Then
-                MsgBox(Err.Description, 16)
+                MsgBox(Err.Description, MsgBoxStyle.Critical)
                 Exit Function
             End If
             On Error GoTo 0
             If L1450Device.Equals(IntPtr.Zero) Then
                 ' The message is shown only when pipe processing was requested. Otherwise the call
                 ' fails silently.
-                If StartPipeProc Then MsgBox("DAQ_SessionOpen: L1450 Device in Slot 0 can't be Get", 16)
+                If StartPipeProc Then MsgBox("DAQ_SessionOpen: L1450 Device in Slot 0 can't be Get", MsgBoxStyle.Critical)
                 Exit Function
             End If
             Dim p = API_OpenLDevice(L1450Device)
             If p.ToInt32 = -1 Then
-                MsgBox("DAQ_SessionOpen: API_OpenLDevice returned ERROR", 16)
+                MsgBox("DAQ_SessionOpen: API_OpenLDevice returned ERROR", MsgBoxStyle.Critical)
                 ' The device is not open yet, so only the release is done, not stop or close.
                 DAQ_SessionClose(True)
                 Exit Function
             End If
 
             If API_LoadBios(L1450Device, String.Concat(Application.StartupPath, "\l1450")) <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_LoadBios returned ERROR", 16)
+                MsgBox("DAQ_SessionOpen: API_LoadBios returned ERROR", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
 
             If API_PlataTest(L1450Device) <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_PlataTest returned ERROR", 16)
+                MsgBox("DAQ_SessionOpen: API_PlataTest returned ERROR", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
             If API_ReadPlataDescr(L1450Device, pd1450) <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_ReadPlataDescr returned ERROR", 16)
+                MsgBox("DAQ_SessionOpen: API_ReadPlataDescr returned ERROR", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
             If API_EnableCorrection(L1450Device, Enable_L1450ADCStreamCorrection) <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_EnableCorrection returned ERROR", 16)
+                MsgBox("DAQ_SessionOpen: API_EnableCorrection returned ERROR", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
 
             ' DAC outputs go to the zero codes of channels 8 and 9 before the streams are
             ' configured.
-            DAQ_DACSetPoint(0, LC(8).Data.CodeOf0)
-            DAQ_DACSetPoint(1, LC(9).Data.CodeOf0)
+            DAQ_DACSetPoint(0, LC(FirstOutputChannel).Data.CodeOf0)
+            DAQ_DACSetPoint(1, LC(LastOutputChannel).Data.CodeOf0)
 
             Dim i As Integer
             Dim ret As Integer = 0
@@ -183,14 +183,14 @@ Module mdlDAQ
 
             ret = API_FillADCparameters(L1450Device, ADCPar)
             If ret <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_FillADCparameters returned ERROR.", 16)
+                MsgBox("DAQ_SessionOpen: API_FillADCparameters returned ERROR.", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
             ADCUsedSize = ADCBufSize
             ret = API_RequestBufferStream(L1450Device, ADCUsedSize, pADC)
             If ret <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_RequestBufferStream returned ERROR.", 16)
+                MsgBox("DAQ_SessionOpen: API_RequestBufferStream returned ERROR.", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
@@ -198,7 +198,7 @@ Module mdlDAQ
                     ADCDataAddr, ADCSyncAddr, pADC)
             If ret <> 0 Then
                 MsgBox("DAQ_SessionOpen: API_SetParametersStreamADC returned ERROR.", _
-                16)
+                MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
@@ -215,7 +215,7 @@ Module mdlDAQ
             DACPar.DacNumber = 0 'DAC A
             ret = API_FillDACparameters(L1450Device, DACPar)
             If ret <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_FillDACparameters returned ERROR.", 16)
+                MsgBox("DAQ_SessionOpen: API_FillDACparameters returned ERROR.", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
@@ -223,14 +223,14 @@ Module mdlDAQ
 
             ret = API_RequestBufferStream(L1450Device, DACUsedSize, pDAC)
             If ret <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_RequestBufferStream returned ERROR.", 16)
+                MsgBox("DAQ_SessionOpen: API_RequestBufferStream returned ERROR.", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
 
-            ret = API_SetParametersStreamDAC(L1450Device, DACPar, DACUsedSize, DACDataAddr, DACSyncAddr, 2)
+            ret = API_SetParametersStreamDAC(L1450Device, DACPar, DACUsedSize, DACDataAddr, DACSyncAddr, pDAC)
             If ret <> 0 Then
-                MsgBox("DAQ_SessionOpen: API_SetParametersStreamDAC returned ERROR", 16)
+                MsgBox("DAQ_SessionOpen: API_SetParametersStreamDAC returned ERROR", MsgBoxStyle.Critical)
                 DAQ_SessionClose(False)
                 Exit Function
             End If
@@ -241,13 +241,13 @@ Module mdlDAQ
                 DAQ_DACBufferClean()
                 ret = API_InitStartLDevice(L1450Device)
                 If ret <> 0 Then
-                    MsgBox("DAQ_SessionOpen: API_InitStartLDevice returned ERROR.", 16)
+                    MsgBox("DAQ_SessionOpen: API_InitStartLDevice returned ERROR.", MsgBoxStyle.Critical)
                     DAQ_SessionClose(False)
                     Exit Function
                 End If
                 ret = API_StartLDevice(L1450Device)
                 If ret <> 0 Then
-                    MsgBox("DAQ_SessionOpen: API_StartLDevice returned ERROR.", 16)
+                    MsgBox("DAQ_SessionOpen: API_StartLDevice returned ERROR.", MsgBoxStyle.Critical)
                     DAQ_SessionClose(False)
                     Exit Function
                 End If
@@ -278,20 +278,20 @@ Module mdlDAQ
             If StopLDevice Then
                 ret = API_StopLDevice(L1450Device)
                 If ret <> 0 Then
-                    MsgBox("DAQ_SessionClose: API_StopLDevice ERROR", 16)
+                    MsgBox("DAQ_SessionClose: API_StopLDevice ERROR", MsgBoxStyle.Critical)
                     DAQ_SessionClose = False
                 End If
                 ret = API_LoadBios(L1450Device, Application.StartupPath & "\l1450")
                 If ret <> 0 Then
-                    MsgBox("DAQ_SessionClose: ReINIT: API_LoadBios returned ERROR.", 16)
+                    MsgBox("DAQ_SessionClose: ReINIT: API_LoadBios returned ERROR.", MsgBoxStyle.Critical)
                 Else
                     ret = API_EnableCorrection(L1450Device, Enable_L1450ADCStreamCorrection)
                     If ret <> 0 Then
-                        MsgBox("DAQ_SessionClose: ReINIT: API_EnableCorrection returned ERROR.", 16)
+                        MsgBox("DAQ_SessionClose: ReINIT: API_EnableCorrection returned ERROR.", MsgBoxStyle.Critical)
                     Else
 
-                        DAQ_DACSetPoint(0, LC(8).Data.CodeOf0)
-                        DAQ_DACSetPoint(1, LC(9).Data.CodeOf0)
+                        DAQ_DACSetPoint(0, LC(FirstOutputChannel).Data.CodeOf0)
+                        DAQ_DACSetPoint(1, LC(LastOutputChannel).Data.CodeOf0)
                     End If
                 End If
 
@@ -299,14 +299,14 @@ Module mdlDAQ
             End If
             ret = API_CloseLDevice(L1450Device)
             If ret <> 0 Then
-                MsgBox("DAQ_SessionClose: API_CloseLDevice ERROR", 16)
+                MsgBox("DAQ_SessionClose: API_CloseLDevice ERROR", MsgBoxStyle.Critical)
                 DAQ_SessionClose = False
             End If
         End If
         ' Release is always attempted unless offline, even when ReleaseOnly is set.
         ret = API_Release(L1450Device)
         If ret <> 0 Then
-            MsgBox("DAQ_SessionClose: API_Release ERROR", 16)
+            MsgBox("DAQ_SessionClose: API_Release ERROR", MsgBoxStyle.Critical)
             DAQ_SessionClose = False
         End If
         If StopPipesProc Then DAQ_StopPipesProc()
@@ -408,12 +408,12 @@ Module mdlDAQ
 
         NextFDSample_mks = GTime_mks
         ' The loop runs over channels 0 to 9, matching ADCPBlockChannels = 10.
-        For i As Integer = 0 To 9
+        For i As Integer = 0 To LastChannel
 
             If LC(i).Data.Type = 0 Then
-                LC(i).FD.ResetDetector(LC(i).Data.ADCThresholdCode, CStep.Data.FrequencyPeriods, LC(i).Data.CodeOf0, GTime_mks, 11000000)
+                LC(i).FD.ResetDetector(LC(i).Data.ADCThresholdCode, CStep.Data.FrequencyPeriods, LC(i).Data.CodeOf0, GTime_mks, FrequencyDetector.FrequencyDetectorCommonTimeout_mks)
             Else
-                LC(i).FD.ResetDetector(LC(i).Data.ADCThresholdCode, CStep.Data.FrequencyPeriods, DACCode_To_ADCCode(LC(i).Data.CodeOf0, LC(i).Data.ADCChannelRange), GTime_mks, 11000000)
+                LC(i).FD.ResetDetector(LC(i).Data.ADCThresholdCode, CStep.Data.FrequencyPeriods, DACCode_To_ADCCode(LC(i).Data.CodeOf0, LC(i).Data.ADCChannelRange), GTime_mks, FrequencyDetector.FrequencyDetectorCommonTimeout_mks)
             End If
         Next
 
@@ -455,7 +455,7 @@ Module mdlDAQ
         ASyncPar.Data(0) = DACCode
         Dim ret As Integer = API_IoAsync(L1450Device, ASyncPar)
         If ret <> 0 Then
-            MsgBox("DAQ_DACSetPoint: Error setting DAC Value", 16)
+            MsgBox("DAQ_DACSetPoint: Error setting DAC Value", MsgBoxStyle.Critical)
             Exit Sub
         End If
     End Sub
@@ -467,7 +467,7 @@ Module mdlDAQ
         ASyncPar.Chn(0) = ADCChannelParam
         Dim ret As Integer = API_IoAsync(L1450Device, ASyncPar)
         If Not ret = 0 Then
-            MsgBox("DAQ_ADCGetPoint: Error getting ADC Value", 16)
+            MsgBox("DAQ_ADCGetPoint: Error getting ADC Value", MsgBoxStyle.Critical)
             Return 32767
         End If
         Dim Rng As Integer = CInt((ADCChannelParam >> 6) And &H3)
@@ -518,13 +518,13 @@ Module mdlDAQ
 
         ' 4096 channel A
         ' BLANK FIRST HALF
-        ADCCodeDummy = LC(8).Data.CodeOf0
+        ADCCodeDummy = LC(FirstOutputChannel).Data.CodeOf0
 
         ' Only the low 12 bits are the DAC code. Bit 12 (4096) selects channel B.
         DACCodeDA = CShort(ADCCodeDummy And 4095)
         ' 8192 channel B
         ' BLANK SECOND HALF
-        ADCCodeDummy = LC(9).Data.CodeOf0
+        ADCCodeDummy = LC(LastOutputChannel).Data.CodeOf0
         DACCodeDB = CShort((ADCCodeDummy And 4095) Or 4096)
 
         ' 12500 frames of two 2-byte words fill 25000 words, which is DACBufSize. The count must

@@ -60,14 +60,14 @@ Module mdlDAQPipes
             ' ADC slot two pages (2000 slots) before the ADC page matching this DAC page. Example:
             ' DAC position 5000 is page 10, so 10000 + 48000 = 58000, wrapped to 8000. The ADC
             ' position runs 0 to 49000, so 50000 wraps to 0.
-            PBlockToPut = (NextDACPBlockInd \ 500) * 1000 + 48000
-            If PBlockToPut >= 50000 Then PBlockToPut -= 50000
+            PBlockToPut = (NextDACPBlockInd \ DACFIFO) * ADCFIFO + 48000
+            If PBlockToPut >= ADCBufSize Then PBlockToPut -= ADCBufSize
 
             ' Busy-wait, with no timeout, until the ADC position reaches that slot, so both rings
             ' are aligned in time.
             Do
             Loop Until PBlockToPut = Runtime.InteropServices.Marshal.ReadInt32(L1450XP.ADCSyncAddr)
-            NextADCPBlockInd = (NextDACPBlockInd \ 500) * 1000
+            NextADCPBlockInd = (NextDACPBlockInd \ DACFIFO) * ADCFIFO
 
             lbStringWriter.LockedTrace("DAQ_PipesProc: Will enter loop", lbStringWriter.swTraceType.Pipe)
 20:         Do
@@ -83,7 +83,7 @@ Module mdlDAQPipes
                     If PBlockToAccept <= NextADCPBlockInd Then
                         skip = NextADCPBlockInd - PBlockToAccept
                     Else
-                        skip = 50000 - PBlockToAccept + NextADCPBlockInd
+                        skip = ADCBufSize - PBlockToAccept + NextADCPBlockInd
                     End If
                     If 0 <= skip And skip <= 2000 Then
                         lbStringWriter.LockedTrace("DAQ_PipesProc: skiping ADC", lbStringWriter.swTraceType.Pipe)
@@ -93,10 +93,10 @@ Module mdlDAQPipes
                     End If
                 End If
                 If NextADCPBlockInd <> PBlockToAccept Then
-                    lbStringWriter.LockedTrace("ADC Accepting=A" & CStr(PBlockToAccept \ 1000), lbStringWriter.swTraceType.Pipe)
+                    lbStringWriter.LockedTrace("ADC Accepting=A" & CStr(PBlockToAccept \ ADCFIFO), lbStringWriter.swTraceType.Pipe)
                     ' Backlog in ms at 5 µs per slot, so 2000 slots give 10 ms; only the maximum
                     ' is kept.
-                    Dim USED_ms As Double = 5 * IIf(NextADCPBlockInd < PBlockToAccept, PBlockToAccept - NextADCPBlockInd, 50000 - NextADCPBlockInd + PBlockToAccept) / 1000
+                    Dim USED_ms As Double = 5 * IIf(NextADCPBlockInd < PBlockToAccept, PBlockToAccept - NextADCPBlockInd, ADCBufSize - NextADCPBlockInd + PBlockToAccept) / 1000
                     If ADCBufferUsed_ms < USED_ms Then
                         ADCBufferUsed_ms = USED_ms
                     End If
@@ -104,12 +104,12 @@ Module mdlDAQPipes
                     If NextADCPBlockInd < PBlockToAccept Then
                         ' Counts are in blocks of 10 slots. True means the step was stopped, so a
                         ' new step starts from the outer loop.
-                        If DAQ_ADCPipeAccept(NextADCPBlockInd, (PBlockToAccept - NextADCPBlockInd) / 10) Then GoTo 10
+                        If DAQ_ADCPipeAccept(NextADCPBlockInd, (PBlockToAccept - NextADCPBlockInd) / ADCPBlockChannels) Then GoTo 10
                     Else
                         ' A wrapped range is split in two; OrElse skips the second part once the
                         ' step has stopped.
-                        If DAQ_ADCPipeAccept(NextADCPBlockInd, (50000 - NextADCPBlockInd) / 10) OrElse _
-                        DAQ_ADCPipeAccept(0, PBlockToAccept / 10) Then GoTo 10
+                        If DAQ_ADCPipeAccept(NextADCPBlockInd, (ADCBufSize - NextADCPBlockInd) / ADCPBlockChannels) OrElse _
+                        DAQ_ADCPipeAccept(0, PBlockToAccept / ADCPBlockChannels) Then GoTo 10
                     End If
                     NextADCPBlockInd = PBlockToAccept
                     buf = True
@@ -127,13 +127,13 @@ Module mdlDAQPipes
                     End If
                 End If
 
-                lbStringWriter.LockedTrace("DAC Writing=D" & CStr(PBlockToPut \ 500), lbStringWriter.swTraceType.Pipe)
+                lbStringWriter.LockedTrace("DAC Writing=D" & CStr(PBlockToPut \ DACFIFO), lbStringWriter.swTraceType.Pipe)
 
                 ' Counts are in pairs of slots, one per channel.
                 If NextDACPBlockInd < PBlockToPut Then
                     DAQ_DACPipePut(NextDACPBlockInd, (PBlockToPut - NextDACPBlockInd) / 2)
                 Else
-                    DAQ_DACPipePut(NextDACPBlockInd, (25000 - NextDACPBlockInd) / 2)
+                    DAQ_DACPipePut(NextDACPBlockInd, (DACBufSize - NextDACPBlockInd) / 2)
                     DAQ_DACPipePut(0, PBlockToPut / 2)
                 End If
                 NextDACPBlockInd = PBlockToPut
@@ -158,23 +158,23 @@ Module mdlDAQPipes
                     RegCount = 1
                     StopStepAt_mks = Int64.MaxValue
                 Else
-                    DAQ_StepStop(PBlockInd + i * 10)
+                    DAQ_StepStop(PBlockInd + i * ADCPBlockChannels)
                     Return True
                 End If
             End If
 
             If StepSync <> SyncModes.Sync_Disabled Then
                 ' Offsets are in bytes, two per Int16 slot.
-                Dim cur As Int16 = Runtime.InteropServices.Marshal.ReadInt16(L1450XP.ADCDataAddr, 2 * (PBlockInd + i * 10 + SyncChannel))
-                If DAQ_SyncTest(cur) Then DAQ_SyncStart(PBlockInd + i * 10)
-                If SyncTimeoutAt_mks <= GTime_mks Then DAQ_SyncStart(PBlockInd + i * 10)
+                Dim cur As Int16 = Runtime.InteropServices.Marshal.ReadInt16(L1450XP.ADCDataAddr, 2 * (PBlockInd + i * ADCPBlockChannels + SyncChannel))
+                If DAQ_SyncTest(cur) Then DAQ_SyncStart(PBlockInd + i * ADCPBlockChannels)
+                If SyncTimeoutAt_mks <= GTime_mks Then DAQ_SyncStart(PBlockInd + i * ADCPBlockChannels)
             End If
 
             If NextFDSample_mks <= GTime_mks Then       'Laser Frequency Processing
                 NextFDSample_mks += CStep.Data.FrequencySamplePeriod
-                Dim j As Integer = 2 * (PBlockInd + i * 10)
+                Dim j As Integer = 2 * (PBlockInd + i * ADCPBlockChannels)
                 Dim ii As Int32
-                For ii = 0 To 9
+                For ii = 0 To LastChannel
                     LC(ii).FD.AcceptSignalCode(Runtime.InteropServices.Marshal.ReadInt16(L1450XP.ADCDataAddr, j + 2 * ii), GTime_mks)
                 Next
             End If
@@ -185,29 +185,29 @@ Module mdlDAQPipes
                 If PBlocksSkipped = PBlocksToSkip Then 'Point aquired
                     PBlocksSkipped = 0
                     ' Copies the 10 slots of this block to the result at point NextPBlock.
-                    Runtime.InteropServices.Marshal.Copy(L1450XP.ADCDataAddr + 2 * (PBlockInd + i * 10), pCurRes.ADCData, NextPBlock * 10, 10)
+                    Runtime.InteropServices.Marshal.Copy(L1450XP.ADCDataAddr + 2 * (PBlockInd + i * ADCPBlockChannels), pCurRes.ADCData, NextPBlock * ADCPBlockChannels, ADCPBlockChannels)
                     NextPBlock += 1
                     pCurRes.NextPoint = NextPBlock
 
                     If NextPBlock = ExpRegPoints Then                           'Meets requirement for number of points
                         ' Continue For skips the increment at the end of the loop, so time is
                         ' advanced here and the next block's slot is passed as the stop position.
-                        GTime_mks += 50
+                        GTime_mks += ADCPBlockTime_mks
 
-                        If DAQ_ADCRegistrationEnd(PBlockInd + (i + 1) * 10) Then Return True
+                        If DAQ_ADCRegistrationEnd(PBlockInd + (i + 1) * ADCPBlockChannels) Then Return True
                         Continue For
                     End If
                 Else
                     PBlocksSkipped += 1
                 End If
             End If
-            GTime_mks += 50                                                 'PBlock carrying 5 ADC values (10 ADC channels)
+            GTime_mks += ADCPBlockTime_mks                                                 'PBlock carrying 5 ADC values (10 ADC channels)
         Next
         Return False
     End Function
     Sub DAQ_ADCRegistrationStart()
         ' Time the points take when no block is skipped, at 50 µs each.
-        Dim SkipRegTime As Int64 = ExpRegPoints * 50
+        Dim SkipRegTime As Int64 = ExpRegPoints * ADCPBlockTime_mks
         ADCMode = ADCModes.ADC_Registration
         If StepReg = RegModes.Reg_Cyclic Then
             ' RegPeriod is in seconds when nonzero, otherwise RegDuration is in ms; IIf evaluates
@@ -217,7 +217,7 @@ Module mdlDAQPipes
             NextRegTime_mks = Int64.MaxValue
         End If
 
-        pCurRes = New Experiment_Result(Experiment_Result.Res_Type.ADC_Results, ExpRegPoints, 10, GTime_mks, DateAdd(DateInterval.Second, GTime_mks / 1000000, PipesProcStarted_Date), CStep)
+        pCurRes = New Experiment_Result(Experiment_Result.Res_Type.ADC_Results, ExpRegPoints, ADCPBlockChannels, GTime_mks, DateAdd(DateInterval.Second, GTime_mks / 1000000, PipesProcStarted_Date), CStep)
         lbStringWriter.LockedTrace(" -- NEW Reg Started. RESULT N (sync or reg) " & CStr(pCurRes.ResNumber), lbStringWriter.swTraceType.Pipe)
         NextPBlock = 0
         ' Blocks dropped between recorded points, rounded. Example: RegDuration 100 ms and 1000
@@ -229,7 +229,7 @@ Module mdlDAQPipes
     End Sub
     Function DAQ_ADCRegistrationEnd(ByVal StoppedADCPBlock As Integer) As Boolean
         Dim i As Integer
-        For i = 0 To 9
+        For i = 0 To LastChannel
             pCurRes.Frequency(i) = LC(i).FD.Frequency
         Next
         ' Negative RegCount means no limit; a positive count drops by one per registration, and
@@ -263,7 +263,7 @@ Module mdlDAQPipes
                 Else
                     If ActSyncPulse0 Then
                         cur = CStep.PChannel0.NextTik
-                        If OverWrite OrElse cur <> LC(8).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(cur And &HFFF))
+                        If OverWrite OrElse cur <> LC(FirstOutputChannel).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(cur And &HFFF))
                         If CStep.PChannel0.PInd = 0 Then
                             ActSyncPulse0 = False
                             ' Without overwrite, writing ends as soon as no sync pulse remains
@@ -272,7 +272,7 @@ Module mdlDAQPipes
                         End If
                     Else
                         ' Idle level while no sync pulse is active.
-                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(LC(8).Data.CodeOf0 And &HFFF))
+                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 0), CShort(LC(FirstOutputChannel).Data.CodeOf0 And &HFFF))
                     End If
                 End If
             End If
@@ -282,13 +282,13 @@ Module mdlDAQPipes
                 Else
                     If ActSyncPulse1 Then
                         cur = CStep.PChannel1.NextTik
-                        If OverWrite OrElse cur <> LC(9).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(cur And &HFFF Or &H1000))
+                        If OverWrite OrElse cur <> LC(LastOutputChannel).Data.CodeOf0 Then Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(cur And &HFFF Or &H1000))
                         If CStep.PChannel1.PInd = 0 Then
                             ActSyncPulse1 = False
                             If Not OverWrite And Not ActSyncPulse0 Then Exit Sub
                         End If
                     Else
-                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(LC(9).Data.CodeOf0 And &HFFF Or &H1000))
+                        Runtime.InteropServices.Marshal.WriteInt16(L1450XP.DACDataAddr, 2 * (PBlockInd + i * 2 + 1), CShort(LC(LastOutputChannel).Data.CodeOf0 And &HFFF Or &H1000))
                     End If
                 End If
             End If
@@ -334,15 +334,15 @@ Module mdlDAQPipes
                 CStep.PChannel0.Rewind()
                 ' At 20 µs per tick, further edges cannot restart pulsing until the longer pulse
                 ' has been played.
-                If PulsingAvailableAT_mks < CStep.PChannel0.TotalTiks * 20 + GTime_mks Then
-                    PulsingAvailableAT_mks = CStep.PChannel0.TotalTiks * 20 + GTime_mks
+                If PulsingAvailableAT_mks < CStep.PChannel0.TotalTiks * DACPBlockTime_mks + GTime_mks Then
+                    PulsingAvailableAT_mks = CStep.PChannel0.TotalTiks * DACPBlockTime_mks + GTime_mks
                 End If
             End If
             ActSyncPulse1 = (StepPulse1 = PulseModes.Pulse_Sync)
             If ActSyncPulse1 Then
                 CStep.PChannel1.Rewind()
-                If PulsingAvailableAT_mks < CStep.PChannel1.TotalTiks * 20 + GTime_mks Then
-                    PulsingAvailableAT_mks = CStep.PChannel1.TotalTiks * 20 + GTime_mks
+                If PulsingAvailableAT_mks < CStep.PChannel1.TotalTiks * DACPBlockTime_mks + GTime_mks Then
+                    PulsingAvailableAT_mks = CStep.PChannel1.TotalTiks * DACPBlockTime_mks + GTime_mks
                 End If
             End If
             If ActSyncPulse0 Or ActSyncPulse1 Then
@@ -364,28 +364,28 @@ Module mdlDAQPipes
 
         ' Buffer-relative time of the edge's block; both rings span 250 ms, so the same time
         ' addresses the DAC ring.
-        SyncAtADCBuf_mks = 50 * (SyncAtADCPBlockInd \ 10)
+        SyncAtADCBuf_mks = ADCPBlockTime_mks * (SyncAtADCPBlockInd \ ADCPBlockChannels)
 
         lbStringWriter.LockedTrace("--S1- SyncAtADCPBlockInd=" & CStr(SyncAtADCPBlockInd) & " SyncAtADCBuf_mks=" & CStr(SyncAtADCBuf_mks), lbStringWriter.swTraceType.Pipe)
 
         ' The pulse starts 30 ms after the edge, at 10 µs per DAC slot, rounded up to an even slot
         ' and wrapped. Example: ADC slot 20000 is 100000 µs, which gives DAC slot 13000.
         ReqDACPBlockInd = (SyncAtADCBuf_mks + 30000) \ 10
-        ReqDACPBlockInd = ((ReqDACPBlockInd + 1) \ 2) * 2 Mod 25000
-        ReqDACPageInd = (ReqDACPBlockInd \ 500) * 500
+        ReqDACPBlockInd = ((ReqDACPBlockInd + 1) \ 2) * 2 Mod DACBufSize
+        ReqDACPageInd = (ReqDACPBlockInd \ DACFIFO) * DACFIFO
 
-        CurDACPageInd = Runtime.InteropServices.Marshal.ReadInt32(L1450XP.DACSyncAddr) Mod 25000
+        CurDACPageInd = Runtime.InteropServices.Marshal.ReadInt32(L1450XP.DACSyncAddr) Mod DACBufSize
         ' Distance in slots from the device's DAC position forward to the required page.
-        DiffPBlocks = IIf(CurDACPageInd < ReqDACPageInd, ReqDACPageInd - CurDACPageInd, 25000 - CurDACPageInd + ReqDACPageInd)
+        DiffPBlocks = IIf(CurDACPageInd < ReqDACPageInd, ReqDACPageInd - CurDACPageInd, DACBufSize - CurDACPageInd + ReqDACPageInd)
 
         ' Beyond 2000 slots ahead, the start is moved to 500 slots past the device position and
         ' the pulse's leading idle ticks are cut to compensate. Example: Diff 24000 gives a cut of
         ' 1500 slots; if 1000 can be cut, MaxSyncPulseShift_ms records 5 ms.
         If DiffPBlocks > 2000 Then
-            Dim CutPBlocks As Int32 = 25000 - DiffPBlocks + 500
+            Dim CutPBlocks As Int32 = DACBufSize - DiffPBlocks + DACFIFO
             Dim CutPulses As Int32 = DAQ_CutSyncPulses(CutPBlocks)
             ReqDACPBlockInd += CutPBlocks
-            ReqDACPBlockInd = ReqDACPBlockInd Mod 25000
+            ReqDACPBlockInd = ReqDACPBlockInd Mod DACBufSize
             Dim ShiftShift As Double = (CutPBlocks - CutPulses) * 10 / 1000
 
             If MaxSyncPulseShift_ms < ShiftShift Then MaxSyncPulseShift_ms = ShiftShift
@@ -398,7 +398,7 @@ Module mdlDAQPipes
         If ReqDACPBlockInd < NextDACPBlockInd Then
             DAQ_DACPipePut(ReqDACPBlockInd, (NextDACPBlockInd - ReqDACPBlockInd) / 2, Not ActSyncPulse0, Not ActSyncPulse1, False)
         Else
-            DAQ_DACPipePut(ReqDACPBlockInd, (25000 - ReqDACPBlockInd) / 2, Not ActSyncPulse0, Not ActSyncPulse1, False)
+            DAQ_DACPipePut(ReqDACPBlockInd, (DACBufSize - ReqDACPBlockInd) / 2, Not ActSyncPulse0, Not ActSyncPulse1, False)
             If ActSyncPulse0 Or ActSyncPulse1 Then DAQ_DACPipePut(0, NextDACPBlockInd / 2, Not ActSyncPulse0, Not ActSyncPulse1, False)
         End If
 
@@ -421,8 +421,8 @@ Module mdlDAQPipes
         ' Slots converted to pairs.
         Dim LocSyncPulseShift As Integer = DACSyncPulseShift \ 2
         'if current sync pulses step<>0 then locvariable <- pulse delay ELSE locavariable is already set to maxvalue
-        If ActSyncPulse0 Then d0Delay = IIf(CStep.PChannel0.VD(0).Value = LC(8).Data.CodeOf0, CStep.PChannel0.VD(0).Delay, 0)
-        If ActSyncPulse1 Then d1Delay = IIf(CStep.PChannel1.VD(0).Value = LC(9).Data.CodeOf0, CStep.PChannel1.VD(0).Delay, 0)
+        If ActSyncPulse0 Then d0Delay = IIf(CStep.PChannel0.VD(0).Value = LC(FirstOutputChannel).Data.CodeOf0, CStep.PChannel0.VD(0).Delay, 0)
+        If ActSyncPulse1 Then d1Delay = IIf(CStep.PChannel1.VD(0).Value = LC(LastOutputChannel).Data.CodeOf0, CStep.PChannel1.VD(0).Delay, 0)
 
         Dim Shift As Int32 = Math.Min(d0Delay, d1Delay)
 

@@ -5,12 +5,12 @@ Module mdlDAQSerial
     ''' Ring of 5000 packets at 10 Int16 slots each (50000), matching ADCUsedSize below; the receive
     ''' handler fills slots 0 to 7 of every 10.
     ''' </summary>
-    Public ADCRegDATA(49999) As Int16
+    Public ADCRegDATA(ADCBufSize - 1) As Int16
     ''' <summary>
     ''' 25000 slots, matching DACUsedSize; the pipe thread writes them as pairs, one slot per DAC
     ''' channel.
     ''' </summary>
-    Public DACPulseDATA(24999) As Int16
+    Public DACPulseDATA(DACBufSize - 1) As Int16
     Public gchADCRegDATA As GCHandle, gchDACPulseDATA As GCHandle  'handle wich bind DATA array
 
     ''' <summary>
@@ -29,7 +29,7 @@ Module mdlDAQSerial
     Dim buf As Byte()
 
     Public Sub DAQSerial_Init()
-        L1450XP.ADCUsedSize = 50000
+        L1450XP.ADCUsedSize = ADCBufSize
         ' Pinned so the address stays valid; the handles must stay allocated while these addresses
         ' are in use.
         gchADCRegDATA = GCHandle.Alloc(ADCRegDATA, GCHandleType.Pinned)
@@ -38,7 +38,7 @@ Module mdlDAQSerial
         gchRegSyncHolder = GCHandle.Alloc(RegSyncHolder, GCHandleType.Pinned)     'to bind RegSyncHolder varaible
         L1450XP.ADCSyncAddr = gchRegSyncHolder.AddrOfPinnedObject       'Address of Holded varaible
 
-        L1450XP.DACUsedSize = 25000
+        L1450XP.DACUsedSize = DACBufSize
         gchDACPulseDATA = GCHandle.Alloc(DACPulseDATA, GCHandleType.Pinned)
         L1450XP.DACDataAddr = gchDACPulseDATA.AddrOfPinnedObject
 
@@ -124,7 +124,7 @@ Module mdlDAQSerial
 
                 For x = 0 To COM_FPBlocks - 1
                     Array.Copy(buf, COM_PacketBytes * x, COM_ADCPBlock, 0, COM_PacketBytes)
-                    i = RegSyncLocal + 10 * x
+                    i = RegSyncLocal + ADCPBlockChannels * x
 
                     If COM_ADCPBlock(0) <> &HA5 Then
                     End If
@@ -157,10 +157,10 @@ Module mdlDAQSerial
 
                 ' The position is only wrapped at the end of a batch, so batches must end exactly
                 ' at 50000: 100-packet batches step by 1000 and wrap after 50.
-                If RegSyncLocal + 10 * COM_FPBlocks >= 50000 Then
+                If RegSyncLocal + ADCPBlockChannels * COM_FPBlocks >= ADCBufSize Then
                     RegSyncHolder(0) = 0
                 Else
-                    RegSyncHolder(0) = RegSyncLocal + 10 * COM_FPBlocks
+                    RegSyncHolder(0) = RegSyncLocal + ADCPBlockChannels * COM_FPBlocks
                 End If
 
             Case MSCommLib.OnCommConstants.comEvEOF

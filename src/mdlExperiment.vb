@@ -209,8 +209,8 @@ Module mdlExperiment
             "; End of Step Condition: " & ExpSteps(StepInd).Type_String & _
             "; Registration: " & ExpSteps(StepInd).Registration_String & _
             "; Synchronization: " & ExpSteps(StepInd).Synchronization_String & _
-            "; " & LC(8).Name & ": " & ExpSteps(StepInd).OutputChannel_String(0) & _
-            "; " & LC(9).Name & ": " & ExpSteps(StepInd).OutputChannel_String(1) & _
+            "; " & LC(FirstOutputChannel).Name & ": " & ExpSteps(StepInd).OutputChannel_String(0) & _
+            "; " & LC(LastOutputChannel).Name & ": " & ExpSteps(StepInd).OutputChannel_String(1) & _
             "; Frequency Detection: " & ExpSteps(StepInd).FrequencyDetection_String)
 
             ' This field order must match the Inputs in Experiment_FromFile exactly. StepText goes
@@ -245,7 +245,7 @@ Module mdlExperiment
             While Not (pRes Is Nothing)
                 With pRes
                     If .Type = Experiment_Result.Res_Type.ADC_Results Then
-                        For k = 0 To 9
+                        For k = 0 To LastChannel
                             Write(1, "Registration", ExpSteps(StepInd).Data.StepNumber, Test, .StartedAt, .StartedDate, k, LC(k).Data.Name, pRes.Frequency(k))
                             ' Every line carries exactly ExpRegPoints values, the count the reader
                             ' expects from the header. ExpRegPoints must be at least 1, because
@@ -323,13 +323,13 @@ ToFileEr:
         Dim StepInd As Integer
         Dim FileVersion As Integer
         Dim LastResPoint As Integer
-        Dim LastSyncPoint As Integer
+        Dim FileLastChannel As Integer
         Dim Date_Value As Date
         Dim AdcChannelNumber As Integer
-        Dim LastInputChannel As Integer
+        Dim FileInputChannels As Integer
         Dim Test As Integer
-        Dim FrequencyX As Double
-        Dim LastOutputChannel As Integer
+        Dim DoubleValue As Double
+        Dim IntValue As Integer
         Dim pRes As Experiment_Result
         Dim ResType As String
 
@@ -351,12 +351,12 @@ ToFileEr:
         RDsys("Response Data File", FileVersion)
         ' Newer formats are refused before any field is interpreted.
         If FileVersion > 11 Then Err.Raise(vbObjectError + 513, , "Unsupported Response Data File Version: " & CStr(FileVersion))
-        RDsys("InputChannels", LastInputChannel)
-        RDsys("OutputChannels", LastOutputChannel)
-        ' LastOutputChannel serves as scratch here and in many reads below. These values are read
+        RDsys("InputChannels", FileInputChannels)
+        RDsys("OutputChannels", IntValue)
+        ' IntValue serves as scratch here and in many reads below. These values are read
         ' only to keep the stream position.
-        RDsys("FirstInputChannel", LastOutputChannel)
-        RDsys("FirstOutputChannel", LastOutputChannel)
+        RDsys("FirstInputChannel", IntValue)
+        RDsys("FirstOutputChannel", IntValue)
 
         RDsys("ExpSyncSampling", ExpSyncSampling)
         RDsys("ExpRegPoints", ExpRegPoints)
@@ -379,20 +379,20 @@ ToFileEr:
         RD2("Scenario:", fResponse.txtScenario.Text)
         RD1("Description:")
 
-        RDsys("MaxCommentLine", LastOutputChannel)
-        For i = 0 To LastOutputChannel
+        RDsys("MaxCommentLine", IntValue)
+        For i = 0 To IntValue
             fResponse.txtComment.Text = fResponse.txtComment.Text & IIf(i = 0, "", vbCrLf) & Remove_Delimiter(LineInput(1), """")
         Next
 
-        RDsys("LastChannel", LastSyncPoint)
-        For i = 0 To LastSyncPoint
+        RDsys("LastChannel", FileLastChannel)
+        For i = 0 To FileLastChannel
             RD1("&&&")
             RD1(i)
             Input(1, Test) ' Log Type
             Input(1, AdcChannelNumber)
             ' Inputs (Type 0) map to LC(number) and outputs to LC(8 + number). Output 1 therefore
             ' lands in LC(9).
-            j = IIf(Test = 0, AdcChannelNumber, 8 + AdcChannelNumber)
+            j = IIf(Test = 0, AdcChannelNumber, FirstOutputChannel + AdcChannelNumber)
             LC(j).Data.Type = Test
             LC(j).Data.Number = AdcChannelNumber
             Input(1, LC(j).Name)
@@ -405,17 +405,17 @@ ToFileEr:
             If FileVersion < 11 Then Input(1, r)
             Input(1, LC(j).ADCChannelNumber)
             Input(1, LC(j).ADCChannelRange)
-            Input(1, FrequencyX)
-            LC(j).UserLevelOf0 = CStr(FrequencyX)
-            Input(1, FrequencyX)
-            LC(j).UnitsPerVolt = CStr(FrequencyX)
+            Input(1, DoubleValue)
+            LC(j).UserLevelOf0 = CStr(DoubleValue)
+            Input(1, DoubleValue)
+            LC(j).UnitsPerVolt = CStr(DoubleValue)
             ' Threshold and chart color exist only from version 11. Older files keep the values
             ' Experiment_LoadBlank left.
             If FileVersion >= 11 Then
-                Input(1, FrequencyX)
-                LC(j).ADCChannelThreshold = CStr(FrequencyX)
-                Input(1, LastOutputChannel)
-                LC(j).Data.ChartColor = Color.FromArgb(LastOutputChannel)
+                Input(1, DoubleValue)
+                LC(j).ADCChannelThreshold = CStr(DoubleValue)
+                Input(1, IntValue)
+                LC(j).Data.ChartColor = Color.FromArgb(IntValue)
             End If
             LC(j).Data.UserUnit = Remove_Delimiter(LineInput(1), """")
             LC(j).Set_UserRange(False)
@@ -423,20 +423,20 @@ ToFileEr:
         ' Once the output channels are loaded, both DAC outputs are set to their CodeOf0, but only
         ' if a DAQ session can be opened.
         If DAQ_SessionOpen(False) Then
-            DAQ_DACSetPoint(0, LC(8).Data.CodeOf0)
-            DAQ_DACSetPoint(1, LC(9).Data.CodeOf0)
+            DAQ_DACSetPoint(0, LC(FirstOutputChannel).Data.CodeOf0)
+            DAQ_DACSetPoint(1, LC(LastOutputChannel).Data.CodeOf0)
             DAQ_SessionClose(False, False, False)
         End If
         fResponse.Refresh_Channels()
-        RDsys("Max_Chart", LastOutputChannel)
+        RDsys("Max_Chart", IntValue)
         For i = 0 To 3
             RD1("&&&")
             RD1(i)
             Input(1, ChartChannel(i))
             Input(1, ChartScale(i))
             Input(1, ChartDot(i))
-            Input(1, LastOutputChannel)
-            ChartColor(i) = Color.FromArgb(LastOutputChannel)
+            Input(1, IntValue)
+            ChartColor(i) = Color.FromArgb(IntValue)
         Next
         ' Chart pages are stored only from version 11. Older files just reset the existing pages.
         If FileVersion >= 11 Then
@@ -483,13 +483,13 @@ ToFileEr:
                 ExpSteps(StepInd).Data.RegPeriod = CInt(IIf(ExpSteps(StepInd).Data.RegSync, 0, r))
             End If
             Input(1, ExpSteps(StepInd).SyncMode)
-            Input(1, LastOutputChannel)
+            Input(1, IntValue)
             ' Older files numbered the output channels straight after the inputs, so a source at
             ' or above InputChannels is moved to start at 8. With 4 inputs, source 4 becomes 4 + 8
             ' - 4 = 8, the first output. Version 11 files write InputChannels as 8, so their
             ' indices stay unchanged.
-            If LastOutputChannel >= LastInputChannel Then LastOutputChannel += 8 - LastInputChannel
-            ExpSteps(StepInd).SyncSource = CStr(LastOutputChannel)
+            If IntValue >= FileInputChannels Then IntValue += FirstOutputChannel - FileInputChannels
+            ExpSteps(StepInd).SyncSource = CStr(IntValue)
             Input(1, ExpSteps(StepInd).Data.SyncLevel)
             Input(1, ExpSteps(StepInd).SyncEdge)
             Input(1, ExpSteps(StepInd).Data.SyncStorePeriods)
@@ -563,14 +563,14 @@ ToFileEr:
                         ' channel. A new result is created only on the first of them, while Test
                         ' is 0.
                         If Test = 0 Then
-                            pRes = New Experiment_Result(Experiment_Result.Res_Type.ADC_Results, ExpRegPoints, 10, 0, #12:00:00 AM#, ExpSteps(StepInd))
-                            ReDim pRes.UserData(9, ExpRegPoints - 1)
+                            pRes = New Experiment_Result(Experiment_Result.Res_Type.ADC_Results, ExpRegPoints, ADCPBlockChannels, 0, #12:00:00 AM#, ExpSteps(StepInd))
+                            ReDim pRes.UserData(LastChannel, ExpRegPoints - 1)
                         End If
                         RD1(ExpSteps(StepInd).Data.StepNumber)
                         ' This field holds the writer's result counter. It is read into a scratch
                         ' variable and dropped, and the channel field after StartedAt is checked
                         ' against Test instead.
-                        Input(1, LastOutputChannel)
+                        Input(1, IntValue)
                         Input(1, pRes.StartedAt)
                         If FileVersion >= 11 Then Input(1, pRes.StartedDate)
                         RD1(Test)
@@ -578,17 +578,17 @@ ToFileEr:
                         If FileVersion >= 11 Then
                             Input(1, pRes.Frequency(Test))
                         Else
-                            Input(1, FrequencyX)
+                            Input(1, DoubleValue)
                         End If
                         pRes.Amplitude(Test) = 0
                         For j = 0 To ExpRegPoints - 1
-                            Input(1, FrequencyX)
+                            Input(1, DoubleValue)
                             ' Amplitude is the largest absolute sample of the channel. For samples
                             ' -3.2, 1.5 and 0.7 it becomes 3.2.
-                            If pRes.Amplitude(Test) < Math.Abs(FrequencyX) Then
-                                pRes.Amplitude(Test) = Math.Abs(FrequencyX)
+                            If pRes.Amplitude(Test) < Math.Abs(DoubleValue) Then
+                                pRes.Amplitude(Test) = Math.Abs(DoubleValue)
                             End If
-                            pRes.UserData(Test, j) = (CDbl(FrequencyX))
+                            pRes.UserData(Test, j) = (CDbl(DoubleValue))
                         Next j
                         Test += 1
                         If FileVersion >= 11 Then
@@ -597,30 +597,30 @@ ToFileEr:
                             ' wrap at their own InputChannels count.
                             Test = Test Mod 10
                         Else
-                            Test = Test Mod LastInputChannel
+                            Test = Test Mod FileInputChannels
                         End If
                         pRes.NextPoint = ExpRegPoints
                         pRes.UserDataPoints = ExpRegPoints
                     Case "Synchronization Periods"
-                        pRes = New Experiment_Result(Experiment_Result.Res_Type.Sync_Results, ExpRegPoints, 10, 0, #12:00:00 AM#, ExpSteps(StepInd))
+                        pRes = New Experiment_Result(Experiment_Result.Res_Type.Sync_Results, ExpRegPoints, ADCPBlockChannels, 0, #12:00:00 AM#, ExpSteps(StepInd))
                         RD1(ExpSteps(StepInd).Data.StepNumber)
-                        Input(1, LastOutputChannel)
+                        Input(1, IntValue)
                         Input(1, pRes.StartedAt)
                         If FileVersion >= 11 Then Input(1, pRes.StartedDate)
                         RD1(-1)
                         RD1("Synchronization Periods")
                         ' Sync lines carry 0 in the frequency slot. It is read into scratch and
                         ' dropped.
-                        Input(1, FrequencyX)
-                        LastOutputChannel = -1
+                        Input(1, DoubleValue)
+                        IntValue = -1
                         ' A zero period marks the unused tail. NextPoint becomes the index of the
                         ' first zero, so periods 5, 6, 0, ... give 2. If none is zero, NextPoint
                         ' is ExpRegPoints.
                         For j = 0 To ExpRegPoints - 1
                             Input(1, pRes.SyncPeriods(j))
-                            If (LastOutputChannel = -1) AndAlso (pRes.SyncPeriods(j) = 0) Then LastOutputChannel = j
+                            If (IntValue = -1) AndAlso (pRes.SyncPeriods(j) = 0) Then IntValue = j
                         Next j
-                        pRes.NextPoint = CInt(IIf(LastOutputChannel = -1, ExpRegPoints, LastOutputChannel))
+                        pRes.NextPoint = CInt(IIf(IntValue = -1, ExpRegPoints, IntValue))
                     Case Else
                         Err.Raise(vbObjectError + 513, , "Reading file: Not expected Type of result.")
                 End Select
@@ -927,7 +927,7 @@ FromFileEr:
             Dim minRegDuration As Integer
             ' For example, 1000 points give 50 ms. CInt rounds halves to even, so 30 points give 2
             ' ms.
-            minRegDuration = CInt(ExpRegPoints * 50 / 1000)
+            minRegDuration = CInt(ExpRegPoints * ADCPBlockTime_mks / 1000)
             If ExpSteps(ind).Data.RegDuration < minRegDuration Then
                 MsgBox("Error in the Step Number " & CStr(ExpSteps(ind).StepNumber) & ":" & vbCrLf & vbCrLf & _
                     "Minimum Registration Duration value is the function of Registration Points Quantity, total number of Input Channels and ADC Frequency." & vbCrLf & _

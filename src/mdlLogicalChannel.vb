@@ -6,12 +6,12 @@ Module mdlLogicalChannel
 
         Dim i As Integer
 
-        For i = 0 To 7
+        For i = FirstInputChannel To LastInputChannel
             LC(i) = New Logical_Channel(0, i)
         Next i
 
-        For i = 8 To 9
-            LC(i) = New Logical_Channel(1, i - 8)
+        For i = FirstOutputChannel To LastOutputChannel
+            LC(i) = New Logical_Channel(1, i - FirstOutputChannel)
         Next i
 
         ' Index -1 tells handlers that every channel changed, not just one.
@@ -21,8 +21,8 @@ Module mdlLogicalChannel
         ' failing.
         If DAQ_SessionOpen(False) Then
             ' Both outputs start at their zero code; LC(8) and LC(9) map to DAC numbers 0 and 1.
-            Call DAQ_DACSetPoint(0, LC(8).Data.CodeOf0)
-            Call DAQ_DACSetPoint(1, LC(9).Data.CodeOf0)
+            Call DAQ_DACSetPoint(0, LC(FirstOutputChannel).Data.CodeOf0)
+            Call DAQ_DACSetPoint(1, LC(LastOutputChannel).Data.CodeOf0)
             Call DAQ_SessionClose(False, False, False)
         Else
             fResponse.mnuFileDAQOffLine.Checked = True

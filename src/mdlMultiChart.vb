@@ -40,7 +40,7 @@ Public Module mdlMultiChart
 
         ' The menus have ten fixed channel entries, indices 0 to 9, which line up with LC indices.
         ' The Click handlers treat any Index below 10 as a channel.
-        For i = 0 To 9
+        For i = 0 To LastChannel
             cmnChannels.MenuItems.Add("", AddressOf mniMC_Channels_Click)
             cmnScales.MenuItems.Add("", AddressOf mniMC_Scales_Click)
             cmnShowDots.MenuItems.Add("", AddressOf mniMC_ShowDots_Click)
@@ -159,7 +159,7 @@ Public Module mdlMultiChart
     Public Sub MultiCharts_SetMenusText(ByVal LCIndex As Integer)
         Dim i As Integer
         If LCIndex = -1 Then
-            For i = 0 To 9
+            For i = 0 To LastChannel
                 MultiCharts_SetMenusText(i)
             Next i
         Else
@@ -267,14 +267,14 @@ Public Module mdlMultiChart
     Private Sub cmnChannels_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnChannels.Popup
         Dim i As Integer
         mcContext = sender.SourceControl.Parent.Parent
-        For i = 0 To 9
+        For i = 0 To LastChannel
             cmnChannels.MenuItems(i).Checked = mcContext.mcLCShowChannel(i)
         Next i
     End Sub
     Private Sub cmnScales_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnScales.Popup
         Dim i As Integer
         mcContext = sender.SourceControl.Parent.Parent
-        For i = 0 To 9
+        For i = 0 To LastChannel
             ' Scale and dot entries of hidden channels are disabled.
             cmnScales.MenuItems(i).Enabled = mcContext.mcLCShowChannel(i)
             cmnScales.MenuItems(i).Checked = mcContext.mcLCShowScale(i)
@@ -283,7 +283,7 @@ Public Module mdlMultiChart
     Private Sub cmnShowDots_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnShowDots.Popup
         Dim i As Integer
         mcContext = sender.SourceControl.Parent.Parent
-        For i = 0 To 9
+        For i = 0 To LastChannel
             cmnShowDots.MenuItems(i).Enabled = mcContext.mcLCShowChannel(i)
             cmnShowDots.MenuItems(i).Checked = mcContext.mcLCShowAsDots(i)
         Next i
@@ -307,7 +307,7 @@ Public Module mdlMultiChart
     Private Sub mniMC_Channels_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim i As Integer, bVal As Boolean
         i = CType(sender, MenuItem).Index
-        If i < 10 Then
+        If i <= LastChannel Then
             mcContext.mcLCShowChannel(i) = Not mcContext.mcLCShowChannel(i)
             ' Showing a channel also shows its scale, and hiding it hides the scale. Its dot mode
             ' is reset to lines either way.
@@ -315,7 +315,7 @@ Public Module mdlMultiChart
             mcContext.mcLCShowAsDots(i) = False
         Else
             bVal = (i = 11)
-            For i = 0 To 9
+            For i = 0 To LastChannel
                 mcContext.mcLCShowChannel(i) = bVal
                 ' "Show All" leaves the scales as they were, while "Hide All" clears them.
                 If bVal = False Then mcContext.mcLCShowScale(i) = False
@@ -327,11 +327,11 @@ Public Module mdlMultiChart
     Private Sub mniMC_Scales_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim i As Integer, bVal As Boolean
         i = CType(sender, MenuItem).Index
-        If i < 10 Then
+        If i <= LastChannel Then
             mcContext.mcLCShowScale(i) = Not mcContext.mcLCShowScale(i)
         Else
             bVal = (i = 11)
-            For i = 0 To 9
+            For i = 0 To LastChannel
                 ' Scales, and dots below, are only switched on for channels that are visible.
                 mcContext.mcLCShowScale(i) = bVal And mcContext.mcLCShowChannel(i)
             Next i
@@ -342,11 +342,11 @@ Public Module mdlMultiChart
     Private Sub mniMC_ShowDots_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim i As Integer, bVal As Boolean
         i = CType(sender, MenuItem).Index
-        If i < 10 Then
+        If i <= LastChannel Then
             mcContext.mcLCShowAsDots(i) = Not mcContext.mcLCShowAsDots(i)
         Else
             bVal = (i = 11)
-            For i = 0 To 9
+            For i = 0 To LastChannel
                 mcContext.mcLCShowAsDots(i) = bVal And mcContext.mcLCShowChannel(i)
             Next i
         End If
