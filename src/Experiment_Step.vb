@@ -165,14 +165,14 @@ Public Class Experiment_Step
             On Error GoTo 0
             ' ChangeStatus uses this number minus 1 as a table row index, so 1 is the lowest
             ' value.
-            If (ErrNumber = 0) AndAlso (1 <= temp) AndAlso (temp <= 999) Then
+            If (ErrNumber = 0) AndAlso (1 <= temp) AndAlso (temp <= MaxStep) Then
                 Me.Data.StepNumber = temp
             Else
                 Me.Data.StepNumber = 1 ' Set step number to 1 if the new value is out of range
                 Err.Raise(vbObjectError + 513, , _
                           "Number of the Step." & vbNewLine & vbNewLine & _
                           "'" & number & "' is specified." & vbNewLine & _
-                          "Available values are: 1 to " & CStr(999) & ".")
+                          "Available values are: 1 to " & CStr(MaxStep) & ".")
             End If
         End Set
     End Property
@@ -526,7 +526,7 @@ Public Class Experiment_Step
             On Error GoTo 0
             If (ErrNumber = 0) Then
                 ' Only 0 and 1 are accepted.
-                If (temp = 0) OrElse (temp = 1) Then
+                If (temp = stEdgeType.Rising) OrElse (temp = stEdgeType.Falling) Then
                     Me.Data.SyncEdge = CType(temp, stEdgeType)
                     Exit Property 'Normal Exit
                 End If
@@ -660,7 +660,7 @@ Public Class Experiment_Step
             temp = Integer.Parse(NewModeString)
             ErrNumber = Err.Number
             On Error GoTo 0
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 2) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stMode.Same_as_Previous_Step) Then
                 Me.Pulse0.Mode = CType(temp, stMode)
             Else
                 Me.Pulse0.Mode = stMode.Disabled
@@ -807,7 +807,7 @@ Public Class Experiment_Step
             temp = Integer.Parse(NewTypeString)
             ErrNumber = Err.Number
             On Error GoTo 0
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 1) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stPulseType.Bipolar) Then
                 Me.Pulse0.Type = CType(temp, stPulseType)
             Else
                 Me.Pulse0.Type = stPulseType.Unipolar
@@ -885,7 +885,7 @@ Public Class Experiment_Step
             temp = Integer.Parse(NewTypeString)
             ErrNumber = Err.Number
             On Error GoTo 0
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 3) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stSeriesType.Amplitude_To_Zero) Then
                 Me.Pulse0.SeriesType = CType(temp, stSeriesType)
             Else
                 Me.Pulse0.SeriesType = stSeriesType.All_Equal
@@ -967,7 +967,7 @@ Public Class Experiment_Step
             temp = Integer.Parse(NewModeString)
             ErrNumber = Err.Number
             On Error GoTo 0
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 2) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stMode.Same_as_Previous_Step) Then
                 Me.Pulse1.Mode = CType(temp, stMode)
             Else
                 Me.Pulse1.Mode = stMode.Disabled
@@ -1097,7 +1097,7 @@ Public Class Experiment_Step
             temp = Integer.Parse(NewTypeString)
             ErrNumber = Err.Number
             On Error GoTo 0
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 1) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stPulseType.Bipolar) Then
                 Me.Pulse1.Type = CType(temp, stPulseType)
             Else
                 Me.Pulse1.Type = stPulseType.Unipolar
@@ -1169,7 +1169,7 @@ Public Class Experiment_Step
             temp = Integer.Parse(NewTypeString)
             ErrNumber = Err.Number
             On Error GoTo 0
-            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= 3) Then
+            If (ErrNumber = 0) AndAlso (0 <= temp) AndAlso (temp <= stSeriesType.Amplitude_To_Zero) Then
                 Me.Pulse1.SeriesType = CType(temp, stSeriesType)
             Else
                 Me.Pulse1.SeriesType = stSeriesType.All_Equal
@@ -1407,9 +1407,9 @@ Public Class Experiment_Step
             pRes.MaxPeriod = Math.Abs(SyncPeriod)
         End If
 
-        ' ChannelMaxValue(10) keeps the largest MaxPeriod seen over all blocks.
-        If ChannelMaxValue(10) < pRes.MaxPeriod Then
-            ChannelMaxValue(10) = pRes.MaxPeriod
+        ' ChannelMaxValue(LC_Max - 1) keeps the largest MaxPeriod seen over all blocks.
+        If ChannelMaxValue(LC_Max - 1) < pRes.MaxPeriod Then
+            ChannelMaxValue(LC_Max - 1) = pRes.MaxPeriod
         End If
 
         ' The increment comes last because the write and the first-point test above use the index

@@ -237,7 +237,7 @@ Public Class MultiChart
             CType(Me.Controls(2), MultiChart).MessageToAll(mesNumber)
         Else  ' process message
             Select Case mesNumber
-                Case 0  ' restore Y0 to half of the screen
+                Case WMessages.chReset  ' restore Y0 to half of the screen
                     If (Me.mcViewMode = MultiChartViewMode.mcLCChart) Then
                         mcLCZeroPixelShift = 0
                     ElseIf Me.mcViewMode = MultiChartViewMode.mcSyncChart Then
@@ -245,7 +245,7 @@ Public Class MultiChart
                         ' i.e. the bottom line. Example: 385 gives row 384.
                         mcSyncZeroPixelShift = -(Me.mcSyncPixelsHeight \ 2)
                     End If
-                Case 1  ' shows this chart "back in bounds"
+                Case WMessages.chSaveScales  ' shows this chart "back in bounds"
                     ' Clearing the cached max makes the next MultiChart_AcceptLCData recompute
                     ' every scale from the channel settings.
                     For i As Integer = 0 To mcLCUserLevelMax.GetUpperBound(0)

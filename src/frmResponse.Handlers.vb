@@ -371,10 +371,10 @@ Partial Public Class frmResponse
 		'** or by selecting menu Run = Start Experiment                      *
 		'***********************************************************************
 		
-		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = 999 Then
+		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = MaxStep Then
 			' Steps are limited to 999 rows in Tables(0). The same equality test is repeated for
 			' New and Insert.
-			MsgBox("It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is " & 999 & ".", MsgBoxStyle.Critical, Nothing)
+			MsgBox("It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is " & MaxStep & ".", MsgBoxStyle.Critical, Nothing)
 			Exit Sub
 		End If
 		
@@ -431,8 +431,8 @@ Partial Public Class frmResponse
 	Private Sub mnuStepNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepNew.Click, mnuMStepNew.Click
 		tabResponse.SelectedTab = tabResponse.TabPages(0)
 		
-		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = 999 Then
-			MsgBox("It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is " & 999 & ".", MsgBoxStyle.Critical, Nothing)
+		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = MaxStep Then
+			MsgBox("It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is " & MaxStep & ".", MsgBoxStyle.Critical, Nothing)
 			Exit Sub
 		End If
 		
@@ -442,8 +442,8 @@ Partial Public Class frmResponse
 	Private Sub mnuStepInsert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStepInsert.Click, mnuMStepInsert.Click
 		tabResponse.SelectedTab = tabResponse.TabPages(0)
 		
-		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = 999 Then
-			MsgBox("It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is " & 999 & ".", MsgBoxStyle.Critical, Nothing)
+		If Main.fResponse.dstExperiment.Tables(0).Rows.Count = MaxStep Then
+			MsgBox("It is not possible to add new Step." & vbCrLf & vbCrLf & "Maximum number of Steps is " & MaxStep & ".", MsgBoxStyle.Critical, Nothing)
 			Exit Sub
 		End If
 		
@@ -804,7 +804,7 @@ Partial Public Class frmResponse
 		
 		' Pages added for charts must carry this tag and have the MultiChart as Controls(0), which
 		' the next check relies on.
-		If Not TabNxt.Tag = "MultiChartPage" Then
+		If Not TabNxt.Tag = MultiChartPage_Signature Then
 			MsgBox("Current Page is Not a MultyChart Page.", MsgBoxStyle.Critical, Nothing)
 			Exit Sub
 		End If
@@ -831,7 +831,7 @@ Partial Public Class frmResponse
 			Exit Sub
 		End If
 		
-		If Not TabNxt.Tag = "MultiChartPage" Then
+		If Not TabNxt.Tag = MultiChartPage_Signature Then
 			MsgBox("Current Page is Not a MultyChart Page.", MsgBoxStyle.Critical, Nothing)
 			Exit Sub
 		End If

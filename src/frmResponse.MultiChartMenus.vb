@@ -16,7 +16,7 @@ Partial Public Class frmResponse
 		If Not PageX Is Nothing Then
 			' Tag is compared as a string, so only pages tagged exactly "MultiChartPage" go
 			' further.
-			If PageX.Tag <> "MultiChartPage" Then
+			If PageX.Tag <> MultiChartPage_Signature Then
 				MsgBox("Current Page is Not a MultyChart Page.", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical)
             ElseIf Not TypeOf PageX.Controls.Item(0) Is MultiChart Then
                 MsgBox("Must not happen: 0 index Control of TabPage is not a MultiChart Object!", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical)
@@ -33,7 +33,7 @@ Partial Public Class frmResponse
 	Private Sub mnuMCPBottom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMCPBottom.Click
 		Dim PageX As TabPage = tabResults.SelectedTab
 		If Not PageX Is Nothing Then
-			If PageX.Tag <> "MultiChartPage" Then
+			If PageX.Tag <> MultiChartPage_Signature Then
 				MsgBox("Current Page is Not a MultyChart Page.", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical)
             ElseIf Not TypeOf PageX.Controls.Item(0) Is MultiChart Then
                 MsgBox("Must not happen: 0 index Control of TabPage is not a MultiChart Object!", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical)

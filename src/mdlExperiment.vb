@@ -46,8 +46,8 @@ Module mdlExperiment
         MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllRemove, 0, MultiChart.VF_Type.vfRegistration)
         MultiChart.MultiChart_RaiseEvent_ViewFinderAction(MultiChart.VF_Action.vfAllRemove, 0, MultiChart.VF_Type.vfSyncPeriods)
 
-        For cmbInd As Integer = 0 To 3
-            cmbChannel(cmbInd).SelectedIndex = 11
+        For cmbInd As Integer = 0 To Max_Chart
+            cmbChannel(cmbInd).SelectedIndex = LC_Max
         Next
 
         fResponse.dstExperiment.Tables(0).Rows.Clear()
@@ -154,10 +154,10 @@ Module mdlExperiment
         ' refuses anything above 11.
         WRsys("Response Data File", 11) ' DON'T FORGET TO UPDATE DESCRIPTION
 
-        WRsys("InputChannels", 8)
-        WRsys("OutputChannels", 2)
-        WRsys("FirstInputChannel", 0)
-        WRsys("FirstOutputChannel", 8)
+        WRsys("InputChannels", InputChannels)
+        WRsys("OutputChannels", OutputChannels)
+        WRsys("FirstInputChannel", FirstInputChannel)
+        WRsys("FirstOutputChannel", FirstOutputChannel)
 
         WRsys("ExpSyncSampling", ExpSyncSampling)
         WRsys("ExpRegPoints", ExpRegPoints)
@@ -188,11 +188,11 @@ Module mdlExperiment
             LC(i).Data.ChartColor.ToArgb, LC(i).Data.UserUnit)
         Next
 
-        WRsys("Max_Chart", 3)
-        For i = 0 To 3
+        WRsys("Max_Chart", Max_Chart)
+        For i = 0 To Max_Chart
             ' The chart channel field is always written as 11, the index Experiment_LoadBlank puts
             ' in every cmbChannel. The reader loads it into ChartChannel(i).
-            WriteLine(1, "&&&", i, 11, mdlCharts.ChartScale(i), mdlCharts.ChartDot(i), mdlCharts.ChartColor(i).ToArgb)
+            WriteLine(1, "&&&", i, LC_Max, mdlCharts.ChartScale(i), mdlCharts.ChartDot(i), mdlCharts.ChartColor(i).ToArgb)
         Next
 
         MultiCharts_ToFile(fResponse.tabResults)
@@ -429,7 +429,7 @@ ToFileEr:
         End If
         fResponse.Refresh_Channels()
         RDsys("Max_Chart", IntValue)
-        For i = 0 To 3
+        For i = 0 To Max_Chart
             RD1("&&&")
             RD1(i)
             Input(1, ChartChannel(i))
