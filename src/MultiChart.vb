@@ -294,7 +294,6 @@ Public Class MultiChart
     End Sub
     Private Shared Function MultiChart_GetCustomizedButton(ByVal btnText As String) As Button
         Dim btn As New Button
-        btn = New Button
         btn.Text = btnText
         btn.Size = New Size(20, 18)
         btn.Dock = DockStyle.Left

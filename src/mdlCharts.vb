@@ -199,7 +199,7 @@ Public Module mdlCharts
 
 #Region "RESET"
 	Sub Charts_SetAllChannelMaxValue(ByVal SetMaxPeriod As Boolean)
-		Dim i, m As Integer
+		Dim i As Integer
 
 		For i = 0 To LC_Max - 2
 			' The larger absolute user limit gives a range that is symmetric about the middle
@@ -284,7 +284,6 @@ Public Module mdlCharts
 	Public Sub Charts_Resize()
 		Dim ChBodyHeight, ChBodyWidth As Integer
 		Dim ChHeight, ChWidth As Integer
-		Dim x, y As Integer
 		Dim IX, IY As Integer
 		Dim cc As Integer
 
@@ -518,7 +517,7 @@ Public Module mdlCharts
 			Next
 
             If fResponse.cmbReg.Items.Count <> 0 Then fResponse.cmbReg.SelectedIndex = 0
-            If Response_1_1.fResponse.cmbSync.Items.Count <> 0 Then fResponse.cmbSync.SelectedIndex = 0
+            If fResponse.cmbSync.Items.Count <> 0 Then fResponse.cmbSync.SelectedIndex = 0
         End If
 	End Sub
 

@@ -168,7 +168,7 @@ Module mdlExperiment
 
         WR2("Experiment:", Path.GetFileNameWithoutExtension(fname))
         WR2("Date:", fResponse.txtDate.Tag)
-        WR2("Status:", tExpStatus(CInt(ExpStatus)))
+        WR2("Status:", tExpStatus(ExpStatus))
         WR2("Executor:", fResponse.txtExecutor.Text)
         WR2("Scenario:", fResponse.txtScenario.Text)
         WR1("Description:")
@@ -204,8 +204,8 @@ Module mdlExperiment
         For StepInd = 0 To LastResPoint
             ' This human-readable summary is for the spreadsheet view only. The reader skips it
             ' with a single LineInput. LC(8) and LC(9) are the two output channels.
-            WriteLine(1, "Step Number " & CInt(ExpSteps(StepInd).Data.StepNumber) & _
-            "; Step Status: " & mdlStep.tStepStatus(CInt(ExpSteps(StepInd).Data.StepStatus)) & _
+            WriteLine(1, "Step Number " & ExpSteps(StepInd).Data.StepNumber & _
+            "; Step Status: " & mdlStep.tStepStatus(ExpSteps(StepInd).Data.StepStatus) & _
             "; End of Step Condition: " & ExpSteps(StepInd).Type_String & _
             "; Registration: " & ExpSteps(StepInd).Registration_String & _
             "; Synchronization: " & ExpSteps(StepInd).Synchronization_String & _
@@ -588,7 +588,7 @@ ToFileEr:
                             If pRes.Amplitude(Test) < Math.Abs(DoubleValue) Then
                                 pRes.Amplitude(Test) = Math.Abs(DoubleValue)
                             End If
-                            pRes.UserData(Test, j) = (CDbl(DoubleValue))
+                            pRes.UserData(Test, j) = DoubleValue
                         Next j
                         Test += 1
                         If FileVersion >= 11 Then
@@ -791,7 +791,7 @@ FromFileEr:
     End Function
     Public Sub Experiment_SetStatus(ByVal st As stExpStatus)
         ExpStatus = st
-        fResponse.txtStatus.Text = tExpStatus(CInt(st))
+        fResponse.txtStatus.Text = tExpStatus(st)
     End Sub
     Public Sub Experiment_SetChanged(ByVal flag As Boolean)
         ' Only a real change touches the label. Errors while setting it are ignored.
@@ -820,7 +820,7 @@ FromFileEr:
         ' the end whatever the outcome.
         Experiment_Navigation(False, False)
 
-        Dim StInd As Object = Step_FirstToExecute()
+        Dim StInd As Integer = Step_FirstToExecute()
 
         If StInd = -1 Then
             MsgBox("There is nothing to execute in Experiment.", MsgBoxStyle.Critical)
@@ -836,7 +836,7 @@ FromFileEr:
                         ' from StInd to the last, so with 5 steps and StInd 2 that is 3 steps.
                         If DAQ_ChainStart(StInd, 1) Then Charts_ShowInLoop()
                     Else
-                        If MsgBoxResult.Yes = MsgBox("Start Experiment?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) AndAlso DAQ_ChainStart(StInd, CInt(ExpSteps.GetUpperBound(0) - StInd + 1)) Then _
+                        If MsgBoxResult.Yes = MsgBox("Start Experiment?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) AndAlso DAQ_ChainStart(StInd, ExpSteps.GetUpperBound(0) - StInd + 1) Then _
                             Charts_ShowInLoop()
                     End If
 
@@ -979,7 +979,6 @@ PulseError:
 
         StepsToExecute = 0
         StopStepAt_mks = GTime_mks
-        StepsToExecute = 0
         ' Errors from aborting the input thread are ignored.
         On Error Resume Next
         ThreadAskUserInput.Abort()
@@ -1067,16 +1066,16 @@ PulseError:
             .FillAdjacentFormulas = False
             .PreserveFormatting = True
             .RefreshOnFileOpen = False
-            .RefreshStyle = CInt(1)
+            .RefreshStyle = 1
             .SavePassword = False
             .SaveData = True
             .AdjustColumnWidth = True
-            .RefreshPeriod = CInt(0)
+            .RefreshPeriod = 0
             .TextFilePromptOnRefresh = False
-            .TextFilePlatform = CInt(1251)
-            .TextFileStartRow = CInt(1)
-            .TextFileParseType = CInt(1) 'xlDelimited
-            .TextFileTextQualifier = CInt(1)
+            .TextFilePlatform = 1251
+            .TextFileStartRow = 1
+            .TextFileParseType = 1 'xlDelimited
+            .TextFileTextQualifier = 1
             .TextFileConsecutiveDelimiter = False
             .TextFileTabDelimiter = False
             .TextFileSemicolonDelimiter = False

@@ -383,7 +383,7 @@ Public Module mdlMultiChart
     ''' k = 19 shows WidthDuration * 380 / 400.
     ''' </summary>
     Public Function Info_NumberOfScaleXStepsToFit(ByVal WidthPoints As Integer, ByVal WidthDuration As Double, ByVal P As Panel) As Integer
-        Dim i As Integer, XStep As Single, XGridCount As Integer, k As Integer, TextSize As Size
+        Dim i As Integer, XStep As Single, XGridCount As Integer, k As Integer
         For i = 0 To Info_XGridCounts.GetUpperBound(0)
             XGridCount = Info_XGridCounts(i)
             XStep = WidthPoints / XGridCount
@@ -412,7 +412,6 @@ Public Module mdlMultiChart
         Next OldTbp
     End Sub
     Public Sub MultiChart_DestroyTree(ByVal mcRoot As MultiChart)
-        Dim i As Integer
         On Error Resume Next
         If mcRoot.mcType = MultiChart.MultiChartType.mcNode Then
             ' Children are destroyed before their node.
