@@ -691,7 +691,7 @@ Public Class MultiChart
     End Sub
     Private Shared Function ViewMode_PrepareDataGrid(ByVal mc As MultiChart) As DataGrid
         Dim dg As New DataGrid
-        Dim colAge As DataGridTextBoxColumn
+        Dim GridColumn As DataGridTextBoxColumn
         Dim i As Integer
         ' Grids of all charts in the same mode bind the same shared table.
         Dim tblTmpMem As DataTable = IIf(mc.mcViewMode = MultiChartViewMode.mcLCDataGrid, tblMemReg, tblMemSync)
@@ -712,16 +712,16 @@ Public Class MultiChart
             ' Column 0 is Point and columns 1..10 are the channels, matching the 11 entries of
             ' mcLCTableColWidth.
             For i = 0 To Main.LC.GetUpperBound(0) + 1
-                colAge = New DataGridTextBoxColumn
-                colAge.Alignment = HorizontalAlignment.Right
-                colAge.Width = mc.mcLCTableColWidth(i)
+                GridColumn = New DataGridTextBoxColumn
+                GridColumn.Alignment = HorizontalAlignment.Right
+                GridColumn.Width = mc.mcLCTableColWidth(i)
                 If i = 0 Then
-                    colAge.MappingName = "Point"
-                    colAge.HeaderText = "Point"
+                    GridColumn.MappingName = "Point"
+                    GridColumn.HeaderText = "Point"
                 Else                                        ' = i + LagicalChannel - 1, because i=0 is "Point" column
-                    colAge.MappingName = CStr(i - 1) ' MapNames1 are "0", "1", ... "9" - the same as tblMem.colName s
+                    GridColumn.MappingName = CStr(i - 1) ' MapNames1 are "0", "1", ... "9" - the same as tblMem.colName s
                 End If
-                GridTableStyle1.GridColumnStyles.Add(colAge)
+                GridTableStyle1.GridColumnStyles.Add(GridColumn)
             Next
             ' Resets the shared fill cache, so the next paint of any LC grid refills the whole
             ' table.
@@ -730,21 +730,21 @@ Public Class MultiChart
         ElseIf mc.mcViewMode = MultiChartViewMode.mcSyncDataGrid Then
             GridTableStyle1.MappingName = "SyncPeriods"   ' must be the same as tblMem.TableName
             For i = 0 To 2
-                colAge = New DataGridTextBoxColumn
-                colAge.Alignment = HorizontalAlignment.Right
+                GridColumn = New DataGridTextBoxColumn
+                GridColumn.Alignment = HorizontalAlignment.Right
                 Select Case i
                     Case 0
-                        colAge.MappingName = "Time"   ' must be the same as tblMem.colNames
-                        colAge.HeaderText = "Sync Time"
+                        GridColumn.MappingName = "Time"   ' must be the same as tblMem.colNames
+                        GridColumn.HeaderText = "Sync Time"
                     Case 1
-                        colAge.MappingName = "StartShift"   ' must be the same as tblMem.colNames
-                        colAge.HeaderText = "Since last Start"
+                        GridColumn.MappingName = "StartShift"   ' must be the same as tblMem.colNames
+                        GridColumn.HeaderText = "Since last Start"
                     Case 2
-                        colAge.MappingName = "Period"   ' must be the same as tblMem.colNames
-                        colAge.HeaderText = "Period"
+                        GridColumn.MappingName = "Period"   ' must be the same as tblMem.colNames
+                        GridColumn.HeaderText = "Period"
                 End Select
-                colAge.Width = mc.mcSyncTableColWidth(i)
-                GridTableStyle1.GridColumnStyles.Add(colAge)
+                GridColumn.Width = mc.mcSyncTableColWidth(i)
+                GridTableStyle1.GridColumnStyles.Add(GridColumn)
             Next
             LastpSync = Nothing   ' Forces FillSyncPeriodsTable() to refill a table from beginning in mcSyncDataGrid_Paint()
             LastpSyncNextPoint = 0
@@ -1434,13 +1434,13 @@ Public Class MultiChart
         Dim row As Integer
         Dim end_row As Integer
         Dim clear_end_row As Integer
-        Dim LastRowOnScreen As Integer
+        Dim LastChannelColumn As Integer
         Dim col As Integer
         Dim StartFromBeginning As Integer
         Dim pReg As Experiment_Result = mc.mcpReg
         Dim tblReg As DataTable = tblMemReg
         Dim row_data As DataRow
-        LastRowOnScreen = Main.LC.GetUpperBound(0)
+        LastChannelColumn = Main.LC.GetUpperBound(0)
         ' 1) find out might rows of Last Result can be re-used for pReg
         If pReg IsNot Nothing AndAlso LastpReg Is pReg Then
             StartFromBeginning = 0 ' keep same Result and ReuseLines
@@ -1473,7 +1473,7 @@ Public Class MultiChart
             ' The time column spreads Duration evenly over ExpRegPoints. Example: Duration 1000
             ' and 256 points give row 128 = 500.
             row_data(0) = DoubleToFixLenString((row * pReg.Duration) / Main.ExpRegPoints) & sTime
-            For col = 0 To LastRowOnScreen
+            For col = 0 To LastChannelColumn
                 row_data(col + 1) = DoubleToFixLenString(pReg.UserData(col, row)) & GridCellRightBlanks & mc.mcLCUserUnit(col)
             Next
             row_data.EndEdit()
@@ -1483,7 +1483,7 @@ Public Class MultiChart
         For row = end_row To clear_end_row
             row_data = tblReg.Rows(row)
             row_data.BeginEdit()
-            For col = 0 To LastRowOnScreen + 1
+            For col = 0 To LastChannelColumn + 1
                 row_data(col) = ""
             Next
             row_data.EndEdit()

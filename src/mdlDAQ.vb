@@ -512,20 +512,20 @@ Module mdlDAQ
     ' "DAC F O"  -   48    4F  "DAC F F" - 48 ff
 
     Public Sub DAQ_DACBufferClean()
-        Dim ADCCodeDummy, DACCodeDA, DACCodeDB As Short
+        Dim CodeOf0, DACCodeDA, DACCodeDB As Short
         ' --------- Clean segment 
 
 
         ' 4096 channel A
         ' BLANK FIRST HALF
-        ADCCodeDummy = LC(FirstOutputChannel).Data.CodeOf0
+        CodeOf0 = LC(FirstOutputChannel).Data.CodeOf0
 
         ' Only the low 12 bits are the DAC code. Bit 12 (4096) selects channel B.
-        DACCodeDA = CShort(ADCCodeDummy And 4095)
+        DACCodeDA = CShort(CodeOf0 And 4095)
         ' 8192 channel B
         ' BLANK SECOND HALF
-        ADCCodeDummy = LC(LastOutputChannel).Data.CodeOf0
-        DACCodeDB = CShort((ADCCodeDummy And 4095) Or 4096)
+        CodeOf0 = LC(LastOutputChannel).Data.CodeOf0
+        DACCodeDB = CShort((CodeOf0 And 4095) Or 4096)
 
         ' 12500 frames of two 2-byte words fill 25000 words, which is DACBufSize. The count must
         ' follow DACFIFO * DACPages.

@@ -72,7 +72,7 @@ Module mdlDAQPipes
             lbStringWriter.LockedTrace("DAQ_PipesProc: Will enter loop", lbStringWriter.swTraceType.Pipe)
 20:         Do
                 ' Set when this pass accepted or wrote anything.
-                Dim buf As Object = False                           'Used to sleep if both skips are false
+                Dim Worked As Boolean = False                           'Used to sleep if both skips are false
 
                 ' ADC Accept:
                 PBlockToAccept = Runtime.InteropServices.Marshal.ReadInt32(L1450XP.ADCSyncAddr)
@@ -112,7 +112,7 @@ Module mdlDAQPipes
                         DAQ_ADCPipeAccept(0, PBlockToAccept / ADCPBlockChannels) Then GoTo 10
                     End If
                     NextADCPBlockInd = PBlockToAccept
-                    buf = True
+                    Worked = True
                 End If
 30:             ' DAC Put:
                 PBlockToPut = Runtime.InteropServices.Marshal.ReadInt32(L1450XP.DACSyncAddr)
@@ -137,8 +137,8 @@ Module mdlDAQPipes
                     DAQ_DACPipePut(0, PBlockToPut / 2)
                 End If
                 NextDACPBlockInd = PBlockToPut
-                buf = True
-40:             If Not buf And Not SkipADCAccept Then
+                Worked = True
+40:             If Not Worked And Not SkipADCAccept Then
                     Threading.Thread.Sleep(1)
                 End If
             Loop

@@ -134,7 +134,7 @@ Module mdlExperiment
     End Function
     Public Function Experiment_ToFile(ByVal fname As String) As Boolean
         Dim i As Integer, j As Integer, k As Integer
-        Dim Test As Integer, StepInd As Integer
+        Dim ResIndex As Integer, StepInd As Integer
         Dim LastResPoint As Integer
         Dim pRes As Experiment_Result
 
@@ -241,12 +241,12 @@ Module mdlExperiment
             ' All ADC results of the step are written first, then all sync results. Each ADC
             ' result takes ten lines, for channels 0 to 9.
             pRes = ExpSteps(StepInd).pResFirst
-            Test = 1
+            ResIndex = 1
             While Not (pRes Is Nothing)
                 With pRes
                     If .Type = Experiment_Result.Res_Type.ADC_Results Then
                         For k = 0 To LastChannel
-                            Write(1, "Registration", ExpSteps(StepInd).Data.StepNumber, Test, .StartedAt, .StartedDate, k, LC(k).Data.Name, pRes.Frequency(k))
+                            Write(1, "Registration", ExpSteps(StepInd).Data.StepNumber, ResIndex, .StartedAt, .StartedDate, k, LC(k).Data.Name, pRes.Frequency(k))
                             ' Every line carries exactly ExpRegPoints values, the count the reader
                             ' expects from the header. ExpRegPoints must be at least 1, because
                             ' the last value is written with WriteLine to end the line.
@@ -255,23 +255,23 @@ Module mdlExperiment
                             Next j
                             WriteLine(1, .UserData(k, ExpRegPoints - 1))
                         Next k
-                        Test = Test + 1
+                        ResIndex = ResIndex + 1
                     End If
                     pRes = .pNext
                 End With
             End While
 
             pRes = ExpSteps(StepInd).pResFirst
-            Test = 1
+            ResIndex = 1
             While Not (pRes Is Nothing)
                 With pRes
                     If .Type = Experiment_Result.Res_Type.Sync_Results Then
-                        Write(1, "Synchronization Periods", ExpSteps(StepInd).Data.StepNumber, Test, .StartedAt, .StartedDate, -1, "Synchronization Periods", 0)
+                        Write(1, "Synchronization Periods", ExpSteps(StepInd).Data.StepNumber, ResIndex, .StartedAt, .StartedDate, -1, "Synchronization Periods", 0)
                         For j = 0 To ExpRegPoints - 2
                             Write(1, .SyncPeriods(j))
                         Next j
                         WriteLine(1, .SyncPeriods(ExpRegPoints - 1))
-                        Test = Test + 1
+                        ResIndex = ResIndex + 1
                     End If
                     pRes = .pNext
                 End With

@@ -509,18 +509,18 @@ Public Module mdlMultiChart
     Public Sub MultiChart_TreeFromFile(ByVal mcOwner As Control)
         RD1("&&&")
         RD1("MultiChart")
-        Dim mc As MultiChart, mcttFake As MultiChart.MultiChartType, mcNodeDockStyle As DockStyle, mcSignature As String, mcSize As System.Drawing.Size, mcVM As MultiChartViewMode, Spl As Splitter
-        Input(1, mcttFake)
-        Input(1, mcSignature)
+        Dim mc As MultiChart, mcNodeType As MultiChart.MultiChartType, mcNodeDockStyle As DockStyle, mcNodeName As String, mcSize As System.Drawing.Size, mcVM As MultiChartViewMode, Spl As Splitter
+        Input(1, mcNodeType)
+        Input(1, mcNodeName)
         Input(1, mcNodeDockStyle)
         Input(1, mcSize.Width)
         Input(1, mcSize.Height)
         ' The chart is created with no view. Its view is switched on only after all its settings
         ' have been read.
-        mc = New MultiChart(mcOwner, mcttFake, mcNodeDockStyle, mcSize, MultiChartViewMode.mcEmpty, False, mcSignature)
+        mc = New MultiChart(mcOwner, mcNodeType, mcNodeDockStyle, mcSize, MultiChartViewMode.mcEmpty, False, mcNodeName)
         mcOwner.Controls.Add(mc)
         With mc
-            If mcttFake = MultiChart.MultiChartType.mcUser Then
+            If mcNodeType = MultiChart.MultiChartType.mcUser Then
                 RDArray("mcLCShowChannel", .mcLCShowChannel)
                 RDArray("mcLCShowScale", .mcLCShowScale)
                 RDArray("mcLCShowAsDots", .mcLCShowAsDots)
