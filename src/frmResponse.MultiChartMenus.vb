@@ -8,7 +8,7 @@ Partial Public Class frmResponse
 	
 	
 	
-#Region "Multychart Menus"
+#Region "MultiChart Menus"
 	
 	Private Sub mnuMCPTop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMCPTop.Click
 		Dim PageX As TabPage = tabResults.SelectedTab
@@ -45,7 +45,7 @@ Partial Public Class frmResponse
 		End If
 	End Sub
 	
-#End Region 'Multychart Menus
+#End Region 'MultiChart Menus
 	
 	Private Sub txtExecutor_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
 		Experiment_SetChanged(True)
